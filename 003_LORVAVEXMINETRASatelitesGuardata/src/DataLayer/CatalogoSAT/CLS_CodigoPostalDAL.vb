@@ -122,13 +122,14 @@ Namespace DataLayer.CatalogoSAT
         End Function
 
         ''' <summary>
-        ''' NUM_DOC is selected but not copied, so Id keeps the constructor's value. CStr and CBool
+        ''' Id is read from NUM_DOC. CStr and CBool
         ''' throw on a NULL column, which stops the whole FindBy.
         ''' </summary>
         Public Function GetEntityObject(Row As DataRow) As CLS_CodigoPostalInfo
             Try
                 If Row Is Nothing Then Throw New Exception("Sin datos en DataRow")
                 Dim ObjInfo As CLS_CodigoPostalInfo = New CLS_CodigoPostalInfo() With {
+                        .Id = CInt(Row("NUM_DOC")),
                         .C_CodigoPostal = CStr(Row("c_CodigoPostal")),
                         .C_Estado = CStr(Row("c_Estado")),
                         .C_Localidad = CStr(Row("c_Localidad")),

@@ -119,6 +119,7 @@ Namespace DataLayer.CatalogoSAT
             Try
                 If Row Is Nothing Then Throw New Exception("Sin datos en DataRow")
                 Dim Entity = New CLS_EstadoInfo With {
+                            .Id = CInt(Row("NUM_DOC")),
                             .C_Pais = CStr(Row("c_Pais")),
                             .C_Estado = CStr(Row("c_Estado")),
                             .NombreEstado = CStr(Row("NombreEstado"))

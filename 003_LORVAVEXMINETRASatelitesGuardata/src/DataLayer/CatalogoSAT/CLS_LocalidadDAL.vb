@@ -75,13 +75,14 @@ Namespace DataLayer.CatalogoSAT
         End Function
 
         ''' <summary>
-        ''' Id is not read from NUM_DOC and keeps the constructor's value. A NULL column makes CStr
+        ''' Id is read from NUM_DOC. A NULL column makes CStr
         ''' throw, which stops the whole FindBy.
         ''' </summary>
         Public Function GetEntityObject(Row As DataRow) As CLS_LocalidadInfo
             Try
                 If Row Is Nothing Then Throw New Exception("Sin datos en DataRow")
                 Dim ObjInfo As CLS_LocalidadInfo = New CLS_LocalidadInfo() With {
+                        .Id = CInt(Row("NUM_DOC")),
                         .C_Estado = CStr(Row("c_Estado")),
                         .C_Localidad = CStr(Row("c_Localidad")),
                         .Descripcion = CStr(Row("Descripcion"))

@@ -118,6 +118,7 @@ Namespace DataLayer.CatalogoSAT
             Try
                 If Row Is Nothing Then Throw New Exception("Sin datos en DataRow")
                 Dim Entity = New CLS_MunicipioInfo With {
+                            .Id = CInt(Row("NUM_DOC")),
                             .C_Estado = CStr(Row("c_Estado")),
                             .C_Municipio = CStr(Row("c_Municipio")),
                             .Descripcion = CStr(Row("Descripcion"))
