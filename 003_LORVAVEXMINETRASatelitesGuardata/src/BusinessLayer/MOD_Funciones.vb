@@ -988,7 +988,7 @@ Public Module MOD_Funciones
             ' with sufix "X" gives "AYUDA-VentasX".
             Dim helpId As Integer = New CLS_HELP().GetHelpId($"AYUDA-{bookName}{sufix}")
             Dim bookInfo = New CLS_Book().GetBook(bookName)
-            If (helpInfo Is Nothing) OrElse (helpInfo.Id > 0) Then Throw New Exception($"No existe info de la entidad del book")
+            If (bookInfo Is Nothing) OrElse Not (bookInfo.Id > 0) Then Throw New Exception($"No existe info de la entidad del book")
             Return New CLS_HELP().Save(New CLS_TabEstInfo() With {
                                        .Id = helpId,
                                        .Header1 = helpInfo.Header1,

@@ -54,10 +54,10 @@ Namespace DataLayer
                 End With
 
                 Dim buttonList = New CLS_Button().FindBy(New CLS_ButtonInfo With {.IdConfiguracion = dataInfo.IdConfiguracion, .Prompt = dataInfo.Prompt, .ProgramName = dataInfo.ProgramName, .ProgramSectionName = dataInfo.ProgramSectionName})
-                Dim buttonInfo = If(buttonList Is Nothing, New CLS_ButtonInfo, dataInfo)
+                Dim buttonInfo = dataInfo
                 ' A found button keeps its Id and IconPath, so Save updates it and an existing
                 ' icon file is reused.
-                If Not buttonList Is Nothing Then
+                If buttonList IsNot Nothing AndAlso buttonList.Any() Then
                     buttonInfo.Id = buttonList.First.Id
                     buttonInfo.IconPath = buttonList.First.IconPath
                 End If

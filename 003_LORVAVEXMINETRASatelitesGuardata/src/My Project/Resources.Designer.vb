@@ -59,5 +59,164 @@ Namespace My.Resources
                 Return CType(obj, Byte())
             End Get
         End Property
+
+        '''<summary>
+        '''  Looks up a localized resource of type System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property cfdi() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("cfdi", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized resource of type System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property internet() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("internet", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized resource of type System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property open() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("open", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized resource of type System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property pdf_v() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("pdf_v", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized resource of type System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property sync() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("sync", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized resource of type System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property xml() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("xml", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file Get_Dashboard_VisorSAT.sql.
+        '''</summary>
+        Friend ReadOnly Property Get_Dashboard_VisorSAT() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisorSAT", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file Get_Dashboard_VisorSAT_Detail.sql.
+        '''</summary>
+        Friend ReadOnly Property Get_Dashboard_VisorSAT_Detail() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisorSAT_Detail", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file Get_Dashboard_VisorSAT_Master.sql.
+        '''</summary>
+        Friend ReadOnly Property Get_Dashboard_VisorSAT_Master() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisorSAT_Master", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file Get_Dashboard_Visor_Versus.sql.
+        '''</summary>
+        Friend ReadOnly Property Get_Dashboard_Visor_Versus() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_Visor_Versus", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file Get_Dashboard_VisoresSAT_Detail.sql.
+        '''</summary>
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Detail() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Detail", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file Get_Dashboard_VisoresSAT_Master.sql.
+        '''</summary>
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Master() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Master", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file Get_Dashboard_VisoresSAT_Monitor.sql.
+        '''</summary>
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Monitor() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Monitor", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file Get_Dashboard_VisoresSAT_Regimenes_Aplicables.sql.
+        '''</summary>
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Regimenes_Aplicables() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Regimenes_Aplicables", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file Get_Dashboard_VisoresSAT_Versus.sql.
+        '''</summary>
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Versus() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Versus", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file Get_Portal_Visor_SAT.sql.
+        '''</summary>
+        Friend ReadOnly Property Get_Portal_Visor_SAT() As String
+            Get
+                Return ResourceManager.GetString("Get_Portal_Visor_SAT", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string from the file SP_BulkInsertToTables.sql.
+        '''</summary>
+        Friend ReadOnly Property SP_BulkInsertToTables() As String
+            Get
+                Return ResourceManager.GetString("SP_BulkInsertToTables", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace

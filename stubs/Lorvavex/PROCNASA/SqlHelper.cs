@@ -59,10 +59,19 @@ namespace LORVAVEX.PROCNASA.DataAccess
             return command;
         }
 
-        public static DataTable ExecuteDatatable(string sql, string connectionString)
+        private static Dictionary<string, object> Values(System.Data.SqlClient.SqlParameter[] parameters) =>
+            parameters.ToDictionary(p => p.ParameterName, p => p.Value);
+
+        public static DataTable ExecuteDatatable(string sql, string connectionString) => ExecuteDatatable(sql, connectionString, new System.Data.SqlClient.SqlParameter[0]);
+
+        public static int ExecuteNonQuery(string sql, string connectionString) => ExecuteNonQuery(sql, connectionString, new System.Data.SqlClient.SqlParameter[0]);
+
+        public static object ExecuteScalar(string sql, string connectionString) => ExecuteScalar(sql, connectionString, new System.Data.SqlClient.SqlParameter[0]);
+
+        public static DataTable ExecuteDatatable(string sql, string connectionString, params System.Data.SqlClient.SqlParameter[] parameters)
         {
             using (var connection = OpenConnection(connectionString))
-            using (var adapter = new SqliteDataAdapter(CreateCommand(connection, sql)))
+            using (var adapter = new SqliteDataAdapter(CreateCommand(connection, sql, Values(parameters))))
             {
                 var table = new DataTable();
                 adapter.Fill(table);
@@ -70,16 +79,16 @@ namespace LORVAVEX.PROCNASA.DataAccess
             }
         }
 
-        public static int ExecuteNonQuery(string sql, string connectionString)
+        public static int ExecuteNonQuery(string sql, string connectionString, params System.Data.SqlClient.SqlParameter[] parameters)
         {
             using (var connection = OpenConnection(connectionString))
-            using (var command = CreateCommand(connection, sql)) return command.ExecuteNonQuery();
+            using (var command = CreateCommand(connection, sql, Values(parameters))) return command.ExecuteNonQuery();
         }
 
-        public static object ExecuteScalar(string sql, string connectionString)
+        public static object ExecuteScalar(string sql, string connectionString, params System.Data.SqlClient.SqlParameter[] parameters)
         {
             using (var connection = OpenConnection(connectionString))
-            using (var command = CreateCommand(connection, sql)) return command.ExecuteScalar();
+            using (var command = CreateCommand(connection, sql, Values(parameters))) return command.ExecuteScalar();
         }
 
         /// <summary>True when the database the connection string names can be opened.</summary>

@@ -1,0 +1,71 @@
+// Stand-in for the maker's framework: projects (the local list Projects.sys), the licence-service client, and installed satellites.
+// The licence service cannot be reached: its client answers that it is not active and refuses every request.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Xml.Serialization;
+using LORVAVEX.MINETRA.CoreFoundation.CHK_NET.EntityObjects;
+using LORVAVEX.PROCNASA.DataAccess;
+
+namespace LORVAVEX.MINETRA.CoreFoundation.CHK_NET.EntityObjects
+{
+    public class CLS_ProjectInfo
+    {
+        public int Id { get; set; }
+        public string EbookServer { get; set; }
+        public string EbookUser { get; set; }
+        public string EbookPassword { get; set; }
+        public string EbookDatabase { get; set; }
+    }
+
+    public class CLS_SatelliteInfo
+    {
+        public string ProgramCode { get; set; }
+        public bool IsActive { get; set; }
+    }
+}
+
+namespace LORVAVEX.MINETRA.CoreFoundation.Chk_Net.BusinessLayer
+{
+    /// <summary>The projects listed in Projects.sys, beside the program.</summary>
+    public class CLS_Project
+    {
+        public const string ProjectsFile = "Projects.sys";
+
+        public List<CLS_ProjectInfo> DeserializeProjects()
+        {
+            string file = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ProjectsFile);
+            if (!File.Exists(file)) return new List<CLS_ProjectInfo>();
+            using (var reader = File.OpenRead(file))
+                return (List<CLS_ProjectInfo>)new XmlSerializer(typeof(List<CLS_ProjectInfo>)).Deserialize(reader);
+        }
+
+        /// <summary>The listed project with that Id, or Nothing.</summary>
+        public CLS_ProjectInfo GetProjectFromSys(int id) => DeserializeProjects().FirstOrDefault(p => p.Id == id);
+    }
+
+    /// <summary>Client of the maker's licence server, which is not reachable here.</summary>
+    public class CLS_LicenseServiceProxy
+    {
+        public bool LicenseServiceActive() => false;
+
+        public CLS_ProjectInfo GetProject(int id)
+        {
+            throw new InvalidOperationException("El servicio de licencias no está disponible.");
+        }
+    }
+
+    /// <summary>The satellites installed in a project.</summary>
+    public class CLS_SatelliteBAL
+    {
+        public string ConnectionString { get; set; }
+
+        public CLS_SatelliteInfo GetSatellite(string programCode)
+        {
+            var table = Db.Table(ConnectionString, "SELECT CODIGO, ACTIVO FROM dbSATELITES WHERE CODIGO = @p0", programCode);
+            if (table.Rows.Count == 0) return null;
+            return new CLS_SatelliteInfo { ProgramCode = Db.Str(table.Rows[0]["CODIGO"]), IsActive = Db.Bool(table.Rows[0]["ACTIVO"]) };
+        }
+    }
+}
