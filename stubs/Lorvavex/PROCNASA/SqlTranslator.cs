@@ -10,7 +10,7 @@ namespace LORVAVEX.PROCNASA.DataAccess
         {
             // CLS_DefaultProceduresDAL.vb:27-32 (SP_BulkInsertToTables), CLS_ProceduresDbBAL.UpdateBaseStoredProcedure:
             // CREATE / ALTER PROCEDURE name ... keeps the procedure where sysobjects lists it
-            var procedure = Regex.Match(sql, @"^\s*(CREATE|ALTER)\s+PROC(?:EDURE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?", RegexOptions.IgnoreCase);
+            var procedure = Regex.Match(sql, @"^(?:\s*--[^\n]*\n)*\s*(CREATE|ALTER)\s+PROC(?:EDURE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?", RegexOptions.IgnoreCase);
             if (procedure.Success)
             {
                 string name = procedure.Groups[2].Value, text = sql.Trim().Replace("'", "''");
