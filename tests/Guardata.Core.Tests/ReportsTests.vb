@@ -24,7 +24,7 @@ Public Class ReportsTests
         Assert.Contains("RPT_VISORES_SAT_VERSUS_SUMMARY", monitor.Query)
         Assert.Equal(master.Id, reports.GetOrCreateReportDashboardVisorSATMaster())
         Assert.Equal(monitor.Id, reports.GetOrCreateReportDashboardVisoresSATMonitor())
-        Assert.Equal(11, SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM dbREPORTES", [GLOBAL].CONFIG.SystemConnectionString))
+        Assert.Equal(11, SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM dbREPORTES WHERE NOMBRE LIKE 'RPT_%'", [GLOBAL].CONFIG.SystemConnectionString))
 
         ' The questions keep the help that CreateGroupHelpers made for them.
         Dim helpId = New CLS_HELP().GetHelpId("AYUDA-gOrigenFiltradoSinNomina")

@@ -68,7 +68,7 @@ Public Class CLS_Utilerias
         For Each dt As DataColumn In ConfigMultiCompany.Table.Columns
             ' IndexOf is case-sensitive, so only columns spelled with a capital "S" count.
             If dt.ColumnName.IndexOf("Semestre") >= 0 Then
-                If ConfigMultiCompany(dt) <> DBNull.Value Then
+                If Not IsDBNull(ConfigMultiCompany(dt)) Then
                     SemestersByYear.Add(Convert.ToInt32(ConfigMultiCompany(dt)))
                 End If
             End If

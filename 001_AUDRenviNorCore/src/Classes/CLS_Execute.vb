@@ -98,7 +98,7 @@ Public Class CLS_Execute
             ' Taken from the file version of the running assembly, not from any setting.
             SateliteProductVersion = FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly().Location).FileVersion
 
-            If CONFIG IsNot Nothing OrElse String.IsNullOrEmpty(CONFIG.SystemConnectionString) Then
+            If CONFIG Is Nothing OrElse String.IsNullOrEmpty(CONFIG.SystemConnectionString) Then
                 ' An empty or whitespace path uses the constructor without a location.
                 If String.IsNullOrWhiteSpace(Path) Then
                     CONFIG = New CLS_Config99("LORVAVEX")
@@ -138,7 +138,7 @@ Public Class CLS_Execute
                 Environment.CurrentDirectory = path
             End If
 
-            If CONFIG IsNot Nothing OrElse String.IsNullOrEmpty(CONFIG.SystemConnectionString) Then
+            If CONFIG Is Nothing OrElse String.IsNullOrEmpty(CONFIG.SystemConnectionString) Then
                 CONFIG = New CLS_Config99("Lorvavex", path)
                 CONFIG.Read()
 

@@ -10,19 +10,67 @@ using LORVAVEX.PROCNASA.DataAccess;
 
 namespace LORVAVEX.MINETRA.CoreFoundation.CHK_NET.EntityObjects
 {
+    /// <summary>A project: its eBook (system), password and Estuder databases, with the server and credentials of each.</summary>
     public class CLS_ProjectInfo
     {
         public int Id { get; set; }
+        public int IdSerial { get; set; }
+        public string ConfigurationName { get; set; }
+        public string ProjectKey { get; set; }
+        public string Exe_Version { get; set; }
         public string EbookServer { get; set; }
         public string EbookUser { get; set; }
         public string EbookPassword { get; set; }
         public string EbookDatabase { get; set; }
+        public string PasswordServer { get; set; }
+        public string PasswordUser { get; set; }
+        public string PasswordPassword { get; set; }
+        public string PasswordDatabase { get; set; }
+        public string EstuderDatabase { get; set; }
+        public string LicenseObjectId { get; set; }
+        public string LicenseSerial { get; set; }
     }
 
     public class CLS_SatelliteInfo
     {
         public string ProgramCode { get; set; }
         public bool IsActive { get; set; }
+    }
+}
+
+namespace LORVAVEX.MINETRA.CoreFoundation.ConsoftLicenseService
+{
+    public class AuthSoapHd
+    {
+        public string UserName { get; set; }
+        public string Password { get; set; }
+    }
+
+    /// <summary>A project as the licence server describes it.</summary>
+    public class CLS_ProjectInfo
+    {
+        public int Id { get; set; }
+        public string ConfigurationName { get; set; }
+        public string EbookDatabase { get; set; }
+        public string EstuderDatabsase { get; set; }
+        public string PasswordDatabase { get; set; }
+        public string PasswordServer { get; set; }
+        public string PasswordUser { get; set; }
+        public string PasswordPassword { get; set; }
+        public string LicenseObjectId { get; set; }
+    }
+
+    /// <summary>SOAP client of the maker's licence server, which is not reachable here: it refuses every request.</summary>
+    public class Service : IDisposable
+    {
+        public AuthSoapHd AuthSoapHdValue { get; set; }
+
+        public CLS_ProjectInfo GetProject(int id)
+        {
+            throw new InvalidOperationException("El servicio de licencias no está disponible.");
+        }
+
+        public void Dispose() { }
     }
 }
 

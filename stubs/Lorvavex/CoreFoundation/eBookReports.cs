@@ -1,6 +1,7 @@
 // Stand-in for the maker's framework: eBook helps (lookups), template filters and reports, on the SQL stand-in.
 using System.Collections.Generic;
 using System.Data;
+using System.IO;
 using System.Linq;
 using LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects;
 using LORVAVEX.PROCNASA.DataAccess;
@@ -144,6 +145,16 @@ namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
             if (table.Rows.Count == 0) return null;
             DataRow r = table.Rows[0];
             return new CLS_ReportInfo { Id = Db.Int(r["ID"]), Name = Db.Str(r["NOMBRE"]), Description = Db.Str(r["DESCRIPCION"]), Query = Db.Str(r["CONSULTA"]) };
+        }
+
+        /// <summary>Writes the report's file (its RPT, or its SQL when it has none) into the folder and returns the file's path.</summary>
+        public string GetRPTFilePath(string folder, int reportId)
+        {
+            DataRow r = Db.Table(ConnectionString, "SELECT NOMBRE, CONSULTA, RPT FROM dbREPORTES WHERE ID = @p0", reportId).Rows[0];
+            Directory.CreateDirectory(folder);
+            string file = Path.Combine(folder, Db.Str(r["NOMBRE"]) + ".rpt");
+            File.WriteAllText(file, Db.Str(r["RPT"]) ?? Db.Str(r["CONSULTA"]) ?? "");
+            return file;
         }
 
         /// <summary>Writes the report (a new one when its Id is 0) and replaces its questions; returns its Id.</summary>

@@ -27,6 +27,8 @@ namespace LORVAVEX.PROCNASA.BusinessLayer
     public static class CLS_Encryption
     {
         public static string AES256_Decrypt(string value) => value;
+
+        public static string Encrypt(string value) => value;
     }
 }
 
