@@ -44,7 +44,7 @@ Public Class OpcionesMenu
 
     Private Sub PerformProcess()
         Try
-            Dim frm As New xANU100010EMv2
+            Dim frm As New xANU110010 With {.ConfigInfo = New AUD_RenviNorCore.BusinessLayer.CLS_ConfigGralBAL().LoadConfigGral(IO.Path.Combine(Application.StartupPath, "Config"))}
             frm.ShowDialog()
 
         Catch ex As Exception

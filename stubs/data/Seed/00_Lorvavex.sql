@@ -65,3 +65,6 @@ INSERT INTO dbCOMPANIA (RFC, RAZON_SOCIAL) VALUES ('EDE010101AB1', 'Empresa Demo
 -- The CFDI reports that the exports print (the report file is what GetRPTFilePath writes)
 INSERT INTO dbREPORTES (ID, NOMBRE, DESCRIPCION, CONSULTA, RPT) VALUES (1, 'GetComprobantesSAT', 'Comprobante fiscal digital', 'SELECT * FROM gMaestra WHERE NUM_DOC = @gMaestraIds', 'GetComprobantesSAT');
 INSERT INTO dbREPORTES (ID, NOMBRE, DESCRIPCION, CONSULTA, RPT) VALUES (2, 'GetRecibosSAT', 'Recibo de nomina', 'SELECT * FROM gMaestra WHERE NUM_DOC = @gMaestraIds', 'GetRecibosSAT');
+
+-- Session variables that the suite hands to the programs it starts
+CREATE TABLE SESS_VARS (SESSION_ID NVARCHAR(50) NOT NULL, NOMBRE NVARCHAR(100) NOT NULL, VALOR NTEXT);
