@@ -55,10 +55,10 @@ namespace DevExpress.XtraGrid.Views.Grid
         public int DataRowCount => Rows.Count();
         public int RowCount => DataRowCount;
 
-        /// <summary>The index of the focused row, or a negative handle when none is.</summary>
+        /// <summary>The index of the focused row (the first while none is chosen), or a negative handle when there are no rows.</summary>
         public int FocusedRowHandle
         {
-            get => Grid.CurrentRow?.Index ?? -1;
+            get => Grid.CurrentRow?.Index ?? (Grid.Rows.Count > 0 ? 0 : GridControl.InvalidRowHandle);
             set { if (value >= 0 && value < Grid.Rows.Count) Grid.CurrentCell = Grid.Rows[value].Cells.Cast<DataGridViewCell>().FirstOrDefault(c => c.Visible); }
         }
 
@@ -82,6 +82,8 @@ namespace DevExpress.XtraGrid
             Dock = DockStyle.Fill, AllowUserToAddRows = false, AllowUserToDeleteRows = false, ReadOnly = true,
             SelectionMode = DataGridViewSelectionMode.FullRowSelect, AutoGenerateColumns = false, RowHeadersVisible = false
         };
+
+        public const int InvalidRowHandle = int.MinValue;
 
         public GridControl() { Controls.Add(Grid); }
 
