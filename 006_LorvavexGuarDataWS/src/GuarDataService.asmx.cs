@@ -91,8 +91,8 @@ namespace Lorvavex.GuarDataWS
             // This assigns static globals that every request shares. The license, connection
             // settings and user set here stay in effect for every later call until another request
             // overwrites them.
-            LORVAVEX.EVRERA.GLOBAL.CONFIG = BalProject.GetConnectionStringsObject(license.GetProject(Convert.ToInt32(projecTid)));
-            LORVAVEX.EVRERA.GLOBAL.gUsuario = LORVAVEX.EVRERA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX");
+            LORVAVEX.PROCNASA.GLOBAL.CONFIG = BalProject.GetConnectionStringsObject(license.GetProject(Convert.ToInt32(projecTid)));
+            LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX");
             MemoryStream xmlBase64 = this.ReadDataBase64XML(xml);
             DataSet dataSet = new DataSet();
 
@@ -111,10 +111,11 @@ namespace Lorvavex.GuarDataWS
             // These lookups assume the XML has TimbreFiscalDigital, Emisor and Receptor elements
             // with at least one row each. When one is missing, the indexer returns null and the
             // call throws outside the try block, which reaches the caller as a SOAP fault rather
-            // than a result.
+            // than a result. Emisor and Receptor are read in the CFDI's own namespace, since a
+            // complement such as Nómina 1.2 has nodes of the same names.
             string uuidXML = dataSet.Tables["TimbreFiscalDigital"].Rows[0]["UUID"].ToString().ToUpper();
-            string rfcEmisor = dataSet.Tables["Emisor"].Rows[0]["Rfc"].ToString().ToUpper();
-            string rfcReceptor = dataSet.Tables["Receptor"].Rows[0]["Rfc"].ToString().ToUpper();
+            string rfcEmisor = dataSet.Tables["Emisor", dataSet.Tables["Comprobante"].Namespace].Rows[0]["Rfc"].ToString().ToUpper();
+            string rfcReceptor = dataSet.Tables["Receptor", dataSet.Tables["Comprobante"].Namespace].Rows[0]["Rfc"].ToString().ToUpper();
 
             // uuid was upper-cased above and uuidXML here, so letter case in the caller's value
             // does not matter. Whitespace does matter.

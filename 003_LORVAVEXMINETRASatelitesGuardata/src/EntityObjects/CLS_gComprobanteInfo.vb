@@ -6,6 +6,7 @@ Namespace EntityObjects
     Public Class CLS_gComprobanteInfo
 
         Public Property Id As Integer
+        Public Property IdgMaestra As Integer
         Public Property UUID As String
         Public Property InvoiceDate As Date
         Public Property Subtotal As Double

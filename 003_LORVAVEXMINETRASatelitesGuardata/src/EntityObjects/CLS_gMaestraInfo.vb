@@ -33,6 +33,10 @@ Namespace EntityObjects
         Public Property SeConvirtioMXN As Boolean
         Public Property MontoPago As Decimal
         Public Property IsValid As Boolean
+        ''' <summary>
+        ''' The local lodging tax (ISH) the CFDI transfers.
+        ''' </summary>
+        Public Property ISH As Double
         Public Property IdPDF As Integer
         Public Property AcuseCancelado As String
         Public Property ClaveNomina As String

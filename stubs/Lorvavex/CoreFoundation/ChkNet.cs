@@ -89,6 +89,20 @@ namespace LORVAVEX.MINETRA.CoreFoundation.Chk_Net.BusinessLayer
                 return (List<CLS_ProjectInfo>)new XmlSerializer(typeof(List<CLS_ProjectInfo>)).Deserialize(reader);
         }
 
+        /// <summary>The configuration of the project: its databases on its server, with its credentials.</summary>
+        public PROCNASA.BusinessLayer.CLS_Config99 GetConnectionStringsObject(CLS_ProjectInfo project)
+        {
+            var config = new PROCNASA.BusinessLayer.CLS_Config99
+            {
+                Server = project.PasswordServer, Username = project.PasswordUser, Password = project.PasswordPassword, DbSystem = project.EbookDatabase,
+                DbPass = project.PasswordDatabase, DbEstuder = project.EstuderDatabase, ProjectName = project.ConfigurationName, ProjectCode = project.Id.ToString()
+            };
+            config.SystemConnectionString = SqlHelper.BuildSQLConnectionString(config.Server, config.Username, config.Password, config.DbSystem);
+            config.PassConnectionString = SqlHelper.BuildSQLConnectionString(config.Server, config.Username, config.Password, config.DbPass);
+            config.EstuderConnectionString = SqlHelper.BuildSQLConnectionString(config.Server, config.Username, config.Password, config.DbEstuder);
+            return config;
+        }
+
         /// <summary>The listed project with that Id, or Nothing.</summary>
         public CLS_ProjectInfo GetProjectFromSys(int id) => DeserializeProjects().FirstOrDefault(p => p.Id == id);
     }

@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" CodeBehind="GuarDataService.asmx.cs" Class="Lorvavex.GuarDataWS.GuarDataService" %>
