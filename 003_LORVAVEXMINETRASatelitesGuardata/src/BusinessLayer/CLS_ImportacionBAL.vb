@@ -97,7 +97,7 @@ Namespace BusinessLayer
     End Class
 
     ''' <summary>
-    ''' The additional books the import fills from the CFDI: the concepts book (the first flag).
+    ''' The additional books the import fills from the CFDI, by its UUID: the concepts book (the first flag).
     ''' </summary>
     Public Class CLS_AdditionalComponentsBAL
         Public Property ConnectionString As String = PROCNASA.GLOBAL.CONFIG?.SystemConnectionString
@@ -106,11 +106,10 @@ Namespace BusinessLayer
             If Books.Count = 0 OrElse Not Books(0) Then Return
             Dim Root = Xml.Linq.XDocument.Load(FilePath).Root
             Dim Uuid = CLS_IoXMLBAL.Attr(Root.Descendants(CLS_IoXMLBAL.Timbre + "TimbreFiscalDigital").FirstOrDefault(), "UUID")?.ToUpper()
-            Dim Maestra = New CLS_gMaestraDAL With {.ConnectionString = ConnectionString}.GetEntityObjectByUUID(Uuid)
-            SqlHelper.ExecuteNonQuery("DELETE FROM gConceptos WHERE ID_GMAESTRA = @ID", ConnectionString, New SqlParameter("@ID", Maestra.ID))
+            SqlHelper.ExecuteNonQuery("DELETE FROM gConceptos WHERE UUID = @UUID", ConnectionString, New SqlParameter("@UUID", Uuid))
             For Each Concepto In Root.Descendants(Root.Name.Namespace + "Concepto")
                 InsertRow(ConnectionString, "gConceptos", New Dictionary(Of String, Object) From {
-                    {"ID_GMAESTRA", Maestra.ID}, {"ORIGEN", Origen}, {"DESCRIPCION", CLS_IoXMLBAL.Attr(Concepto, "Descripcion")},
+                    {"UUID", Uuid}, {"ORIGEN", Origen}, {"DESCRIPCION", CLS_IoXMLBAL.Attr(Concepto, "Descripcion")},
                     {"CANTIDAD", CLS_IoXMLBAL.Numero(CLS_IoXMLBAL.Attr(Concepto, "Cantidad"))}, {"VALOR_UNITARIO", CLS_IoXMLBAL.Numero(CLS_IoXMLBAL.Attr(Concepto, "ValorUnitario"))},
                     {"IMPORTE", CLS_IoXMLBAL.Numero(CLS_IoXMLBAL.Attr(Concepto, "Importe"))}})
             Next
