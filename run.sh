@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Starts a program of the suite (see README):
 #   bash run.sh renvinor <user> <password> <OPTION> [params...]
+#   bash run.sh syravan <user> <password> <OPTION> [0]
 #   bash run.sh guardataws [port]     GuarDataService on http://127.0.0.1:<port, 8080>/GuarDataService.asmx
 # Windows Forms programs run under Mono, on this display or, without one, under Xvfb.
 set -eu
@@ -16,6 +17,10 @@ case "$program" in
     dotnet build 002_AUDRenviNor/src -nologo -v:q >/dev/null
     cd 002_AUDRenviNor/src/bin/Debug/net48
     gui AUDRenviNor.exe "$@" ;;
+  syravan)
+    dotnet build 004_AuditaNETForms/src -nologo -v:q >/dev/null
+    cd 004_AuditaNETForms/src/bin/Debug/net48
+    gui SyraVan.exe "$@" ;;
   guardataws)
     # The site: the markup, Web.config and Config.xml, the assemblies in bin/, and the stand-in's data at its root
     # (an ASP.NET application's base directory). mono-fastcgi-server4 serves it behind nginx, both on 127.0.0.1.
@@ -52,6 +57,6 @@ CONF
     echo "GuarDataService: http://127.0.0.1:$port/GuarDataService.asmx"
     nginx -c "$site/run/nginx.conf" -g 'daemon off;' ;;
   *)
-    echo "usage: bash run.sh renvinor <user> <password> <OPTION> [params...] | guardataws [port]" >&2
+    echo "usage: bash run.sh renvinor|syravan <user> <password> <OPTION> [params...] | guardataws [port]" >&2
     exit 2 ;;
 esac

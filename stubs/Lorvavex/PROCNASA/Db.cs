@@ -14,13 +14,36 @@ namespace LORVAVEX.PROCNASA.DataAccess
         private static System.Data.SqlClient.SqlParameter[] Args(object[] args) =>
             args.Select((a, i) => new System.Data.SqlClient.SqlParameter("@p" + i, a ?? DBNull.Value)).ToArray();
 
-        internal static DataTable Table(string connectionString, string sql, params object[] args) => SqlHelper.ExecuteDatatable(sql, Conn(connectionString), Args(args));
+        /// <summary>The open structure check's connection, for the system database while one runs.</summary>
+        private static CLS_CHKConnections Check(string connectionString) =>
+            connectionString == null && SqlHelper.CHKConnections != null && SqlHelper.CHKConnections.IsOpen ? SqlHelper.CHKConnections : null;
 
-        internal static int Exec(string connectionString, string sql, params object[] args) => SqlHelper.ExecuteNonQuery(sql, Conn(connectionString), Args(args));
+        private static Mono.Data.Sqlite.SqliteCommand Command(CLS_CHKConnections check, string sql, object[] args)
+        {
+            var command = SqlHelper.CreateCommand(check.SystemConnection, sql, Args(args).ToDictionary(p => p.ParameterName, p => p.Value));
+            command.Transaction = (Mono.Data.Sqlite.SqliteTransaction)check.SystemTransaction;
+            return command;
+        }
+
+        internal static DataTable Table(string connectionString, string sql, params object[] args)
+        {
+            var check = Check(connectionString);
+            if (check == null) return SqlHelper.ExecuteDatatable(sql, Conn(connectionString), Args(args));
+            var table = new DataTable();
+            new Mono.Data.Sqlite.SqliteDataAdapter(Command(check, sql, args)).Fill(table);
+            return table;
+        }
+
+        internal static int Exec(string connectionString, string sql, params object[] args)
+        {
+            var check = Check(connectionString);
+            return check == null ? SqlHelper.ExecuteNonQuery(sql, Conn(connectionString), Args(args)) : Command(check, sql, args).ExecuteNonQuery();
+        }
 
         internal static object Scalar(string connectionString, string sql, params object[] args)
         {
-            object value = SqlHelper.ExecuteScalar(sql, Conn(connectionString), Args(args));
+            var check = Check(connectionString);
+            object value = check == null ? SqlHelper.ExecuteScalar(sql, Conn(connectionString), Args(args)) : Command(check, sql, args).ExecuteScalar();
             return value == DBNull.Value ? null : value;
         }
 

@@ -11,6 +11,9 @@ namespace LORVAVEX.PROCNASA.DataAccess
 {
     public static class SqlHelper
     {
+        /// <summary>The open structure check, whose transaction the framework's classes write through.</summary>
+        public static CLS_CHKConnections CHKConnections { get; set; }
+
         /// <summary>Folder beside the program whose .sql files, in name order, fill a database file the first time it is opened.</summary>
         public const string SeedFolder = "Seed";
 

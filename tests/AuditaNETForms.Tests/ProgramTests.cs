@@ -1,0 +1,35 @@
+using System;
+using System.IO;
+using AuditaNET.Forms;
+using LORVAVEX.PROCNASA.DataAccess;
+using Xunit;
+using static LORVAVEX.PROCNASA.GLOBAL;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace AuditaNETForms.Tests
+{
+    /// <summary>SyraVan.exe's start, with the configuration shipped beside it and fresh project databases.</summary>
+    public class ProgramTests
+    {
+        public ProgramTests()
+        {
+            string data = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data");
+            if (Directory.Exists(data)) Directory.Delete(data, true);
+        }
+
+        [Fact]
+        public void StartSignsInAndDispatchesTheOption()
+        {
+            using (var dialogs = new DialogAnswerer())
+            {
+                Program.Main(new[] { "LORVAVEX", "otra", "CHK" });
+                Program.Main(new[] { "LORVAVEX", "xxxx", "ZZ" });
+                Program.Main(new[] { "LORVAVEX", "xxxx", "chk" });
+                Assert.Equal(new[] { "El usuario especificado no existe, favor de verificar los datos.", "SyraVan.exe Opción seleccionada no existe.",
+                                     "Proceso de verificación terminado correctamente." }, dialogs.Messages);
+            }
+            Assert.Equal("&USR &PASS CHK", SqlHelper.ExecuteScalar("SELECT PARAMETROS FROM dbMENU WHERE CAPTION = 'Verificación de tablas'", CONFIG.SystemConnectionString));
+        }
+    }
+}
