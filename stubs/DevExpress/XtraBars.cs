@@ -11,6 +11,8 @@ namespace DevExpress.XtraBars
 {
     public enum BarItemLinkAlignment { Default, Left, Right }
 
+    public enum BarItemVisibility { Always, Never, OnlyInCustomizing, OnlyInRuntime }
+
     public delegate void ItemClickEventHandler(object sender, ItemClickEventArgs e);
 
     public class BarItemLink
@@ -28,10 +30,15 @@ namespace DevExpress.XtraBars
 
     public class BarItem : Component
     {
+        private bool enabled = true;
+        private BarItemVisibility visibility;
+
         public string Caption { get; set; }
         public int Id { get; set; }
         public string Name { get; set; }
-        public bool Enabled { get; set; } = true;
+        public bool Enabled { get => enabled; set { enabled = value; Changed?.Invoke(); } }
+        public BarItemVisibility Visibility { get => visibility; set { visibility = value; Changed?.Invoke(); } }
+        internal event Action Changed;
         public ImageOptions ImageOptions { get; } = new ImageOptions();
         public BarItemLinkAlignment Alignment { get; set; }
         public event ItemClickEventHandler ItemClick;
@@ -67,6 +74,10 @@ namespace DevExpress.XtraBars.Ribbon
 
     public class RibbonPageGroup : Component
     {
+        private bool visible = true;
+
+        public bool Visible { get => visible; set { visible = value; Changed?.Invoke(); } }
+        internal event Action Changed;
         public string Name { get; set; }
         public string Text { get; set; }
         public RibbonItemLinks ItemLinks { get; } = new RibbonItemLinks();
@@ -122,11 +133,20 @@ namespace DevExpress.XtraBars.Ribbon
             strip.Items.Clear();
             foreach (RibbonPageGroup group in Pages.SelectMany(p => p.Groups))
             {
-                if (strip.Items.Count > 0) strip.Items.Add(new ToolStripSeparator());
+                var separator = new ToolStripSeparator { Visible = strip.Items.Count > 0 };
+                strip.Items.Add(separator);
                 foreach (BarItemLink link in group.ItemLinks)
                 {
                     BarItem item = link.Item;
-                    var button = new ToolStripButton(item.Caption) { Name = item.Name, Enabled = item.Enabled };
+                    var button = new ToolStripButton(item.Caption) { Name = item.Name };
+                    Action show = () =>
+                    {
+                        button.Enabled = item.Enabled;
+                        button.Visible = group.Visible && item.Visibility != BarItemVisibility.Never;
+                    };
+                    show();
+                    item.Changed += show;
+                    group.Changed += show;
                     button.Click += (s, e) => item.PerformClick();
                     strip.Items.Add(button);
                 }

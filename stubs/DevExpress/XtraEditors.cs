@@ -76,6 +76,15 @@ namespace DevExpress.XtraEditors.Repository
     }
 
     public class RepositoryItemProgressBar : RepositoryItem { }
+
+    public class RepositoryItemCheckEdit : RepositoryItem { }
+
+    public class RepositoryItemMemoEdit : RepositoryItem { }
+
+    public class RepositoryItemDateEdit : RepositoryItem
+    {
+        public string DisplayFormatString { get; set; }
+    }
 }
 
 namespace DevExpress.XtraEditors
@@ -195,6 +204,31 @@ namespace DevExpress.XtraEditors
             internal ButtonImageOptions(Button button) { this.button = button; }
             public Image Image { get => button.Image; set => button.Image = value; }
         }
+    }
+
+    public class LabelControl : Label
+    {
+        public LabelControl() { AutoSize = true; }
+    }
+
+    /// <summary>A date picker whose value is DateTime.</summary>
+    public class DateEdit : DateTimePicker
+    {
+        public DateEdit() { Format = DateTimePickerFormat.Custom; CustomFormat = "MMMM yyyy"; }
+
+        public RepositoryItemDateEdit Properties { get; } = new RepositoryItemDateEdit();
+        public object MenuManager { get; set; }
+        public DateTime DateTime { get => Value; set => Value = value; }
+        public object EditValue { get => Value; set => Value = Convert.ToDateTime(value); }
+    }
+
+    /// <summary>Two panels, one above the other (or side by side when Horizontal).</summary>
+    public class SplitContainerControl : SplitContainer, ISupportInitialize
+    {
+        public bool Horizontal { get => Orientation == Orientation.Vertical; set => Orientation = value ? Orientation.Vertical : Orientation.Horizontal; }
+        public int SplitterPosition { get => SplitterDistance; set => SplitterDistance = value; }
+        public void BeginInit() { }
+        public void EndInit() { }
     }
 
     public class GroupControl : GroupBox, ISupportInitialize

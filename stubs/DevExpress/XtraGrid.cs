@@ -1,24 +1,58 @@
-// Stand-in for DevExpress: the data grid, as a DataGridView with its columns and the row calls the suite makes.
+// Stand-in for DevExpress: the data grid, as a DataGridView over the view's columns, with the view's events (display text,
+// unbound columns, row style, layout), a find box, export to xlsx and a print preview.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Data;
+using System.Drawing;
+using System.Drawing.Printing;
+using System.IO;
+using System.IO.Compression;
 using System.Linq;
+using System.Security;
+using System.Text;
 using System.Windows.Forms;
+using DevExpress.Data;
+using DevExpress.XtraEditors.Repository;
 using DevExpress.XtraGrid.Columns;
 using DevExpress.XtraGrid.Views.Base;
 using DevExpress.XtraGrid.Views.Grid;
+
+namespace DevExpress.Data
+{
+    public enum UnboundColumnType { Bound, Integer, Decimal, DateTime, String, Boolean, Object }
+}
+
+namespace DevExpress.XtraPrinting
+{
+    public class XlsxExportOptions { }
+}
 
 namespace DevExpress.XtraGrid.Columns
 {
     public class GridColumn : Component
     {
+        private bool visible;
+        internal DataGridViewColumn Column;
+
         public string Caption { get; set; }
         public string FieldName { get; set; }
         public string Name { get; set; }
-        public bool Visible { get; set; }
         public int VisibleIndex { get; set; } = -1;
-        public int Width { get; set; } = 75;
+        public int Width { get => Column?.Width ?? width; set { width = value; if (Column != null) Column.Width = value; } }
+        private int width = 75;
+        public UnboundColumnType UnboundType { get; set; }
+        public RepositoryItem ColumnEdit { get; set; }
+        public bool Visible { get => visible; set { visible = value; if (Column != null) Column.Visible = value; } }
+
+        /// <summary>The width that shows the caption and every value.</summary>
+        public int GetBestWidth() => Column?.GetPreferredWidth(DataGridViewAutoSizeColumnMode.AllCells, true) ?? Width;
+    }
+
+    public class GridColumnCollection : List<GridColumn>
+    {
+        /// <summary>The column of that field (or name), or null.</summary>
+        public GridColumn this[string fieldName] => this.FirstOrDefault(c => c.FieldName == fieldName) ?? this.FirstOrDefault(c => c.Name == fieldName);
     }
 }
 
@@ -31,6 +65,30 @@ namespace DevExpress.XtraGrid.Views.Base
         public void BeginInit() { }
         public void EndInit() { }
     }
+
+    public class CustomColumnDisplayTextEventArgs : EventArgs
+    {
+        public GridColumn Column { get; internal set; }
+        public object Value { get; internal set; }
+        public string DisplayText { get; set; }
+    }
+
+    public delegate void CustomColumnDisplayTextEventHandler(object sender, CustomColumnDisplayTextEventArgs e);
+
+    public class CustomColumnDataEventArgs : EventArgs
+    {
+        public GridColumn Column { get; internal set; }
+        public object Row { get; internal set; }
+        public bool IsGetData { get; internal set; }
+        public object Value { get; set; }
+    }
+
+    public delegate void CustomColumnDataEventHandler(object sender, CustomColumnDataEventArgs e);
+}
+
+namespace DevExpress.XtraGrid.Views.Layout
+{
+    public class LayoutView : BaseView { }
 }
 
 namespace DevExpress.XtraGrid.Views.Grid
@@ -43,16 +101,56 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool ReadOnly { get; set; }
     }
 
+    public class GridOptionsView
+    {
+        internal Action Changed;
+        private bool showAutoFilterRow;
+        public bool ShowAutoFilterRow { get => showAutoFilterRow; set { showAutoFilterRow = value; Changed?.Invoke(); } }
+        public bool ColumnAutoWidth { get; set; } = true;
+        public bool ShowGroupPanel { get; set; } = true;
+        public bool ShowFooter { get; set; }
+    }
+
+    public class GridOptionsPrint
+    {
+        public bool PrintFooter { get; set; } = true;
+        public bool PrintSelectedRowsOnly { get; set; }
+    }
+
+    public class RowStyleEventArgs : EventArgs
+    {
+        public int RowHandle { get; internal set; }
+        public AppearanceColors Appearance { get; } = new AppearanceColors();
+
+        public class AppearanceColors
+        {
+            public Color BackColor { get; set; }
+            public Color BackColor2 { get; set; }
+        }
+    }
+
+    public delegate void RowStyleEventHandler(object sender, RowStyleEventArgs e);
+
     public class GridView : BaseView
     {
-        public List<GridColumn> Columns { get; } = new List<GridColumn>();
+        public GridView() { OptionsView.Changed = () => GridControl?.ShowFilter(OptionsView.ShowAutoFilterRow || findPanel); }
+
+        private bool findPanel;
+
+        public GridColumnCollection Columns { get; } = new GridColumnCollection();
         public DrawFocusRectStyle FocusRectStyle { get; set; }
         public GridOptionsBehavior OptionsBehavior { get; } = new GridOptionsBehavior();
+        public GridOptionsView OptionsView { get; } = new GridOptionsView();
+        public GridOptionsPrint OptionsPrint { get; } = new GridOptionsPrint();
 
-        private DataGridView Grid => GridControl.Grid;
-        private IEnumerable<DataRowView> Rows => Grid.Rows.Cast<DataGridViewRow>().Select(r => r.DataBoundItem).OfType<DataRowView>();
+        public event CustomColumnDisplayTextEventHandler CustomColumnDisplayText;
+        public event CustomColumnDataEventHandler CustomUnboundColumnData;
+        public event RowStyleEventHandler RowStyle;
+        public event EventHandler Layout;
 
-        public int DataRowCount => Rows.Count();
+        private DataGridView Grid => GridControl.InnerGrid;
+
+        public int DataRowCount => Grid.Rows.Count;
         public int RowCount => DataRowCount;
 
         /// <summary>The index of the focused row (the first while none is chosen), or a negative handle when there are no rows.</summary>
@@ -62,14 +160,116 @@ namespace DevExpress.XtraGrid.Views.Grid
             set { if (value >= 0 && value < Grid.Rows.Count) Grid.CurrentCell = Grid.Rows[value].Cells.Cast<DataGridViewCell>().FirstOrDefault(c => c.Visible); }
         }
 
+        /// <summary>The data item of the row.</summary>
+        public object GetRow(int rowHandle) => rowHandle < 0 || rowHandle >= Grid.Rows.Count ? null : Grid.Rows[rowHandle].DataBoundItem;
+
+        internal static object FieldValue(object row, string fieldName)
+        {
+            if (row is DataRowView view) return view.Row.Table.Columns.Contains(fieldName) ? view[fieldName] : null;
+            return row == null ? null : TypeDescriptor.GetProperties(row)[fieldName]?.GetValue(row);
+        }
+
+        public object GetRowCellValue(int rowHandle, string fieldName) => FieldValue(GetRow(rowHandle), fieldName);
+
+        public object GetRowCellValue(int rowHandle, GridColumn column) =>
+            column?.Column != null && column.UnboundType != UnboundColumnType.Bound ? Grid.Rows[rowHandle].Cells[column.Column.Index].Value : GetRowCellValue(rowHandle, column?.FieldName);
+
         public object GetFocusedRowCellValue(string fieldName) => GetRowCellValue(FocusedRowHandle, fieldName);
 
-        public object GetRowCellValue(int rowHandle, string fieldName) =>
-            rowHandle < 0 ? null : (Grid.Rows[rowHandle].DataBoundItem as DataRowView)?[fieldName];
-
-        public void DeleteRow(int rowHandle) => (Grid.Rows[rowHandle].DataBoundItem as DataRowView)?.Delete();
+        public void DeleteRow(int rowHandle) => (GetRow(rowHandle) as DataRowView)?.Delete();
 
         public void RefreshData() => Grid.Refresh();
+
+        public void BestFitColumns() => Grid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells);
+        public void BestFitColumns(bool applyAutoHeight) => BestFitColumns();
+
+        /// <summary>The grid shows no groups, so there are none to expand or collapse.</summary>
+        public void ExpandAllGroups() { }
+        public void CollapseAllGroups() { }
+
+        public bool IsFindPanelVisible => findPanel;
+        public void ShowFindPanel() { findPanel = true; OptionsView.Changed(); }
+        public void HideFindPanel() { findPanel = false; OptionsView.Changed(); }
+
+        internal string DisplayText(GridColumn column, object value)
+        {
+            var e = new CustomColumnDisplayTextEventArgs { Column = column, Value = value, DisplayText = Convert.ToString(value) };
+            CustomColumnDisplayText?.Invoke(this, e);
+            return e.DisplayText;
+        }
+
+        internal object UnboundValue(GridColumn column, object row)
+        {
+            var e = new CustomColumnDataEventArgs { Column = column, Row = row, IsGetData = true };
+            CustomUnboundColumnData?.Invoke(this, e);
+            return e.Value;
+        }
+
+        internal RowStyleEventArgs Style(int rowHandle)
+        {
+            var e = new RowStyleEventArgs { RowHandle = rowHandle };
+            RowStyle?.Invoke(this, e);
+            return e;
+        }
+
+        internal void OnLayout() => Layout?.Invoke(this, EventArgs.Empty);
+
+        /// <summary>The visible columns and rows (only the selected ones when OptionsPrint says so), as shown.</summary>
+        private List<string[]> Table()
+        {
+            var columns = Columns.Where(c => c.Column != null && c.Visible).OrderBy(c => c.Column.DisplayIndex).ToList();
+            var table = new List<string[]> { columns.Select(c => c.Caption ?? c.FieldName).ToArray() };
+            foreach (DataGridViewRow row in Grid.Rows)
+                if (row.Visible && (!OptionsPrint.PrintSelectedRowsOnly || row.Selected))
+                    table.Add(columns.Select(c => Convert.ToString(row.Cells[c.Column.Index].FormattedValue)).ToArray());
+            return table;
+        }
+
+        /// <summary>Writes the grid as an Excel workbook of one sheet.</summary>
+        public void ExportToXlsx(string filePath, XtraPrinting.XlsxExportOptions options)
+        {
+            var sheet = new StringBuilder("<worksheet xmlns=\"http://schemas.openxmlformats.org/spreadsheetml/2006/main\"><sheetData>");
+            foreach (string[] row in Table())
+                sheet.Append("<row>").Append(string.Concat(row.Select(v => $"<c t=\"inlineStr\"><is><t>{SecurityElement.Escape(v)}</t></is></c>"))).Append("</row>");
+            sheet.Append("</sheetData></worksheet>");
+            var parts = new Dictionary<string, string>
+            {
+                ["[Content_Types].xml"] = "<Types xmlns=\"http://schemas.openxmlformats.org/package/2006/content-types\"><Default Extension=\"rels\" ContentType=\"application/vnd.openxmlformats-package.relationships+xml\"/>" +
+                    "<Default Extension=\"xml\" ContentType=\"application/xml\"/><Override PartName=\"/xl/workbook.xml\" ContentType=\"application/vnd.openxmlformats-officedocument.spreadsheetml.sheet.main+xml\"/>" +
+                    "<Override PartName=\"/xl/worksheets/sheet1.xml\" ContentType=\"application/vnd.openxmlformats-officedocument.spreadsheetml.worksheet+xml\"/></Types>",
+                ["_rels/.rels"] = "<Relationships xmlns=\"http://schemas.openxmlformats.org/package/2006/relationships\"><Relationship Id=\"rId1\" " +
+                    "Type=\"http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument\" Target=\"xl/workbook.xml\"/></Relationships>",
+                ["xl/workbook.xml"] = "<workbook xmlns=\"http://schemas.openxmlformats.org/spreadsheetml/2006/main\" xmlns:r=\"http://schemas.openxmlformats.org/officeDocument/2006/relationships\">" +
+                    "<sheets><sheet name=\"Hoja1\" sheetId=\"1\" r:id=\"rId1\"/></sheets></workbook>",
+                ["xl/_rels/workbook.xml.rels"] = "<Relationships xmlns=\"http://schemas.openxmlformats.org/package/2006/relationships\"><Relationship Id=\"rId1\" " +
+                    "Type=\"http://schemas.openxmlformats.org/officeDocument/2006/relationships/worksheet\" Target=\"worksheets/sheet1.xml\"/></Relationships>",
+                ["xl/worksheets/sheet1.xml"] = sheet.ToString()
+            };
+            if (File.Exists(filePath)) File.Delete(filePath);
+            using (ZipArchive zip = ZipFile.Open(filePath, ZipArchiveMode.Create))
+                foreach (var part in parts)
+                    using (var writer = new StreamWriter(zip.CreateEntry(part.Key).Open(), new UTF8Encoding(false))) writer.Write(part.Value);
+        }
+
+        /// <summary>Shows the grid's rows in a print preview.</summary>
+        public void ShowPrintPreview()
+        {
+            List<string[]> table = Table();
+            var document = new PrintDocument();
+            int next = 0;
+            document.PrintPage += (s, e) =>
+            {
+                float y = e.MarginBounds.Top;
+                using (var font = new Font(FontFamily.GenericSansSerif, 8))
+                    while (next < table.Count && y < e.MarginBounds.Bottom)
+                    {
+                        e.Graphics.DrawString(string.Join("   ", table[next++]), font, Brushes.Black, e.MarginBounds.Left, y);
+                        y += font.GetHeight(e.Graphics);
+                    }
+                e.HasMorePages = next < table.Count;
+            };
+            using (var preview = new PrintPreviewDialog { Document = document }) preview.ShowDialog();
+        }
     }
 }
 
@@ -77,15 +277,41 @@ namespace DevExpress.XtraGrid
 {
     public class GridControl : UserControl, ISupportInitialize
     {
-        internal readonly DataGridView Grid = new DataGridView
-        {
-            Dock = DockStyle.Fill, AllowUserToAddRows = false, AllowUserToDeleteRows = false, ReadOnly = true,
-            SelectionMode = DataGridViewSelectionMode.FullRowSelect, AutoGenerateColumns = false, RowHeadersVisible = false
-        };
-
         public const int InvalidRowHandle = int.MinValue;
 
-        public GridControl() { Controls.Add(Grid); }
+        /// <summary>The grid that shows the main view.</summary>
+        public readonly DataGridView InnerGrid = new DataGridView
+        {
+            Dock = DockStyle.Fill, AllowUserToAddRows = false, AllowUserToDeleteRows = false, SelectionMode = DataGridViewSelectionMode.FullRowSelect,
+            AutoGenerateColumns = false, RowHeadersVisible = false, MultiSelect = true
+        };
+        private readonly TextBox filter = new TextBox { Dock = DockStyle.Top, Visible = false };
+        private bool building;
+
+        public GridControl()
+        {
+            Controls.Add(InnerGrid);
+            Controls.Add(filter);
+            filter.TextChanged += (s, e) => Filter();
+            InnerGrid.DataBindingComplete += (s, e) => FillUnbound();
+            InnerGrid.CellFormatting += (s, e) =>
+            {
+                GridColumn column = View?.Columns.FirstOrDefault(c => c.Column != null && c.Column.Index == e.ColumnIndex);
+                if (column == null || e.RowIndex < 0) return;
+                string text = View.DisplayText(column, e.Value);
+                if (text != Convert.ToString(e.Value)) { e.Value = text; e.FormattingApplied = true; }
+            };
+            InnerGrid.RowPrePaint += (s, e) =>
+            {
+                if (View == null || e.RowIndex < 0) return;
+                Color back = View.Style(e.RowIndex).Appearance.BackColor;
+                InnerGrid.Rows[e.RowIndex].DefaultCellStyle.BackColor = back.IsEmpty ? InnerGrid.DefaultCellStyle.BackColor : back;
+            };
+            InnerGrid.ColumnWidthChanged += (s, e) => { if (!building) View?.OnLayout(); };
+            InnerGrid.ColumnDisplayIndexChanged += (s, e) => { if (!building) View?.OnLayout(); };
+        }
+
+        private GridView View => MainView as GridView;
 
         public BaseView MainView { get; set; }
         public List<BaseView> ViewCollection { get; } = new List<BaseView>();
@@ -93,23 +319,56 @@ namespace DevExpress.XtraGrid
 
         public object DataSource
         {
-            get => Grid.DataSource;
+            get => InnerGrid.DataSource;
             set
             {
+                building = true;
                 BuildColumns();
-                Grid.DataSource = value;
+                InnerGrid.DataSource = value;
+                building = false;
             }
         }
 
         public void BeginInit() { }
         public void EndInit() => BuildColumns();
 
-        /// <summary>A column of the grid for each visible column of the main view, in their visible order.</summary>
+        internal void ShowFilter(bool show)
+        {
+            filter.Visible = show;
+            if (!show) filter.Text = "";
+        }
+
+        /// <summary>A grid column for each column of the main view, in their visible order; unbound ones take their values from the view.</summary>
         private void BuildColumns()
         {
-            if (!(MainView is GridView view) || Grid.Columns.Count > 0) return;
-            foreach (GridColumn column in view.Columns.Where(c => c.Visible).OrderBy(c => c.VisibleIndex))
-                Grid.Columns.Add(new DataGridViewTextBoxColumn { Name = column.Name ?? column.FieldName, DataPropertyName = column.FieldName, HeaderText = column.Caption, Width = column.Width });
+            if (View == null) return;
+            foreach (GridColumn column in View.Columns.Where(c => c.Column == null).OrderBy(c => c.VisibleIndex < 0 ? int.MaxValue : c.VisibleIndex))
+            {
+                DataGridViewColumn gridColumn = column.ColumnEdit is RepositoryItemCheckEdit ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn();
+                gridColumn.Name = column.Name ?? column.FieldName;
+                gridColumn.HeaderText = column.Caption ?? column.FieldName;
+                gridColumn.Width = column.Width;
+                gridColumn.Visible = column.Visible;
+                gridColumn.ReadOnly = true;
+                if (column.UnboundType == UnboundColumnType.Bound) gridColumn.DataPropertyName = column.FieldName;
+                column.Column = gridColumn;
+                InnerGrid.Columns.Add(gridColumn);
+            }
+        }
+
+        private void FillUnbound()
+        {
+            foreach (GridColumn column in View?.Columns.Where(c => c.Column != null && c.UnboundType != UnboundColumnType.Bound) ?? Enumerable.Empty<GridColumn>())
+                foreach (DataGridViewRow row in InnerGrid.Rows)
+                    row.Cells[column.Column.Index].Value = View.UnboundValue(column, row.DataBoundItem);
+        }
+
+        /// <summary>Shows only the rows with a value that holds the find text.</summary>
+        private void Filter()
+        {
+            InnerGrid.CurrentCell = null;
+            foreach (DataGridViewRow row in InnerGrid.Rows)
+                row.Visible = filter.Text.Length == 0 || row.Cells.Cast<DataGridViewCell>().Any(c => Convert.ToString(c.FormattedValue).IndexOf(filter.Text, StringComparison.OrdinalIgnoreCase) >= 0);
         }
     }
 }

@@ -34,6 +34,39 @@ Namespace BusinessLayer
     ''' </summary>
     Public Class CLS_BitacoraBAL
         Public Property ConnectionString As String = PROCNASA.GLOBAL.CONFIG?.SystemConnectionString
+
+        ''' <summary>
+        ''' Records an event of the satellite's log (table gBitacora) in the system database.
+        ''' </summary>
+        Public Shared Sub PushBitacora(Evento As String, Archivo As String, Detalle As String, Cantidad As Integer, Estado As String, Origen As String, Observaciones As String)
+            InsertRow(PROCNASA.GLOBAL.CONFIG.SystemConnectionString, "gBitacora", New Dictionary(Of String, Object) From {
+                {"FECHA", Date.Now}, {"EVENTO", Evento}, {"ARCHIVO", Archivo}, {"DETALLE", Detalle}, {"CANTIDAD", Cantidad}, {"ESTADO", Estado},
+                {"ORIGEN", Origen}, {"OBSERVACIONES", Observaciones}, {"USUARIO", PROCNASA.GLOBAL.gUsuario?.Login}})
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' The groupings a stored CFDI can be assigned to (table gAgrupaciones).
+    ''' </summary>
+    Public Class CLS_AgrupacionesBAL
+        Public Property ConnectionString As String = PROCNASA.GLOBAL.CONFIG?.SystemConnectionString
+
+        Public Function GetEntityObjects() As List(Of CLS_AgrupacionesInfo)
+            Return SqlHelper.ExecuteDatatable("SELECT ID, NOMBRE FROM gAgrupaciones ORDER BY ID", ConnectionString).Rows.Cast(Of DataRow)().
+                Select(Function(r) New CLS_AgrupacionesInfo With {.Id = CInt(r("ID")), .Nombre = CStr(r("NOMBRE"))}).ToList()
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' The groups of stored CFDI.
+    ''' </summary>
+    Public Class CLS_GruposComprobantesBAL
+    End Class
+
+    ''' <summary>
+    ''' The names of the groups of stored CFDI.
+    ''' </summary>
+    Public Class CLS_GruposNombresBAL
     End Class
 
     ''' <summary>
@@ -55,9 +88,14 @@ Namespace BusinessLayer
         Public Property ConnectionString As String = PROCNASA.GLOBAL.CONFIG?.SystemConnectionString
 
         Public Function GetGeneralConfig() As CLS_GeneralConfigInfo
-            Dim Row = SqlHelper.ExecuteDatatable("SELECT TIPO_FECHA, IMPORT_ERROR_PATH FROM gConfiguracionGeneral", ConnectionString).Rows.Cast(Of DataRow)().FirstOrDefault()
+            Dim Row = SqlHelper.ExecuteDatatable("SELECT * FROM gConfiguracionGeneral", ConnectionString).Rows.Cast(Of DataRow)().FirstOrDefault()
             If Row Is Nothing Then Return New CLS_GeneralConfigInfo()
-            Return New CLS_GeneralConfigInfo With {.TipoFecha = CInt(Row("TIPO_FECHA")), .ImportErrorPath = If(IsDBNull(Row("IMPORT_ERROR_PATH")), Nothing, CStr(Row("IMPORT_ERROR_PATH")))}
+            Dim Texto = Function(c As String) If(IsDBNull(Row(c)), Nothing, CStr(Row(c)))
+            Dim SiNo = Function(c As String) Not IsDBNull(Row(c)) AndAlso CBool(Row(c))
+            Return New CLS_GeneralConfigInfo With {
+                .TipoFecha = CInt(Row("TIPO_FECHA")), .ImportErrorPath = Texto("IMPORT_ERROR_PATH"), .ExportNameFormat = Texto("FORMATO_SALIDA"),
+                .MostrarImpuestos = SiNo("MOSTRAR_IMPUESTOS"), .MostrarImpuestosDet = SiNo("MOSTRAR_IMPUESTOS_DET"), .MostrarImpuestosSum = SiNo("MOSTRAR_IMPUESTOS_SUM"),
+                .IDProyEspirit = Texto("ID_PROY_ESPIRIT"), .ImportarEspirit = SiNo("IMPORTAR_ESPIRIT"), .TipoMigracion = If(IsDBNull(Row("TIPO_MIGRACION")), 0, CInt(Row("TIPO_MIGRACION")))}
         End Function
     End Class
 

@@ -44,6 +44,35 @@ Namespace BusinessLayer
             End Try
         End Function
 
+        ''' <summary>
+        ''' The CFDI invoiced in the month of those origins, in the order they were stored.
+        ''' </summary>
+        Public Function GetEntityObjectsByPeriod(Anio As Integer, Mes As Integer, Origenes As IEnumerable(Of String)) As List(Of CLS_gMaestraInfo)
+            Dim Inicio As New Date(Anio, Mes, 1)
+            Dim Parameters = Origenes.Select(Function(o, i) New SqlClient.SqlParameter($"@O{i}", o)).ToList()
+            If Parameters.Count = 0 Then Return New List(Of CLS_gMaestraInfo)
+            Parameters.Add(New SqlClient.SqlParameter("@INICIO", Inicio))
+            Parameters.Add(New SqlClient.SqlParameter("@FIN", Inicio.AddMonths(1)))
+            Return gMaestraDAL.GetSimpleDatatable($"FECHA_FACTURACION >= @INICIO AND FECHA_FACTURACION < @FIN AND ORIGEN IN ({String.Join(", ", Parameters.Take(Parameters.Count - 2).Select(Function(p) p.ParameterName))})",
+                                                  Parameters.ToArray()).Rows.Cast(Of DataRow)().Select(Function(Row) gMaestraDAL.GetEntityObject(Row)).ToList()
+        End Function
+
+        ''' <summary>
+        ''' The federal and local taxes of the CFDI: ID (the CFDI's), IMP (the tax) and IMPORTE.
+        ''' </summary>
+        Public Function GetImpuestos(Ids As IEnumerable(Of Integer)) As DataTable
+            Dim Impuestos As New DataTable()
+            If Not Ids.Any() Then Return Impuestos
+            Dim Lista = String.Join(", ", Ids.Select(Function(i) i.ToString(Globalization.CultureInfo.InvariantCulture)))
+            Dim Consulta = Function(Tabla As String) LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(
+                $"SELECT ID_GMAESTRA AS ID, IMPUESTO AS IMP, SUM(IMPORTE) AS IMPORTE FROM {Tabla} WHERE ID_GMAESTRA IN ({Lista}) GROUP BY ID_GMAESTRA, IMPUESTO", ConnectionString)
+            Impuestos = Consulta("gTraslados")
+            For Each Retencion As DataRow In Consulta("gRetenciones").Rows
+                Impuestos.Rows.Add(Retencion("ID"), $"RET_{Retencion("IMP")}", Retencion("IMPORTE"))
+            Next
+            Return Impuestos
+        End Function
+
         Public Function GetEntityObject(Id As Integer) As CLS_gMaestraInfo
             Return gMaestraDAL.GetEntityObject(Id)
         End Function

@@ -27,7 +27,7 @@ Namespace DataLayer
                 {"DESCUENTO", Info.Descuento}, {"TOTAL", Info.Total}, {"MONEDA", Info.Moneda}, {"TIPO_CAMBIO", Info.TipoDeCambio},
                 {"SE_CONVIRTIO_MXN", Info.SeConvirtioMXN}, {"MONTO_PAGO", Info.MontoPago}, {"IS_VALID", Info.IsValid}, {"ID_PDF", Info.IdPDF},
                 {"ACUSE_CANCELADO", Info.AcuseCancelado}, {"CLAVE_NOMINA", Info.ClaveNomina}, {"TIPO_NOMINA", Info.TipoNomina},
-                {"PERIODICIDAD_PAGO", Info.PeriodicidadPago}, {"ISH", Info.ISH}}
+                {"PERIODICIDAD_PAGO", Info.PeriodicidadPago}, {"ISH", Info.ISH}, {"CANCELADO", Info.Cancelado}}
         End Function
 
         Private Shared Function Parameters(Columns As Dictionary(Of String, Object)) As SqlParameter()
@@ -74,7 +74,7 @@ Namespace DataLayer
                 .Moneda = Texto(Row("MONEDA")), .TipoDeCambio = Numero(Row("TIPO_CAMBIO")), .SeConvirtioMXN = Not IsDBNull(Row("SE_CONVIRTIO_MXN")) AndAlso CBool(Row("SE_CONVIRTIO_MXN")),
                 .MontoPago = If(IsDBNull(Row("MONTO_PAGO")), 0D, CDec(Row("MONTO_PAGO"))), .IsValid = Not IsDBNull(Row("IS_VALID")) AndAlso CBool(Row("IS_VALID")),
                 .IdPDF = If(IsDBNull(Row("ID_PDF")), 0, CInt(Row("ID_PDF"))), .AcuseCancelado = Texto(Row("ACUSE_CANCELADO")),
-                .ClaveNomina = Texto(Row("CLAVE_NOMINA")), .TipoNomina = Texto(Row("TIPO_NOMINA")), .PeriodicidadPago = Texto(Row("PERIODICIDAD_PAGO")), .ISH = Numero(Row("ISH"))}
+                .ClaveNomina = Texto(Row("CLAVE_NOMINA")), .TipoNomina = Texto(Row("TIPO_NOMINA")), .PeriodicidadPago = Texto(Row("PERIODICIDAD_PAGO")), .ISH = Numero(Row("ISH")), .Cancelado = Not IsDBNull(Row("CANCELADO")) AndAlso CBool(Row("CANCELADO"))}
         End Function
 
         ''' <summary>

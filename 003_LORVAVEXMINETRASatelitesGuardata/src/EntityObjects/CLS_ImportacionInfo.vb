@@ -31,6 +31,14 @@ Namespace EntityObjects
     End Class
 
     ''' <summary>
+    ''' A grouping of stored CFDI.
+    ''' </summary>
+    Public Class CLS_AgrupacionesInfo
+        Public Property Id As Integer
+        Public Property Nombre As String
+    End Class
+
+    ''' <summary>
     ''' The text of a CFDI while the import trims it.
     ''' </summary>
     Public Class CLS_ComprobanteInfo
@@ -57,6 +65,19 @@ Namespace EntityObjects
         ''' The folder that receives the files that cannot be imported.
         ''' </summary>
         Public Property ImportErrorPath As String
+        ''' <summary>
+        ''' The output file name format of exported CFDI (see CLS_gMaestraBAL.GetMaestraOutputFileName).
+        ''' </summary>
+        Public Property ExportNameFormat As String
+        Public Property MostrarImpuestos As Boolean
+        Public Property MostrarImpuestosDet As Boolean
+        Public Property MostrarImpuestosSum As Boolean
+        ''' <summary>
+        ''' The Espirit project the documents are loaded into, and whether they are.
+        ''' </summary>
+        Public Property IDProyEspirit As String
+        Public Property ImportarEspirit As Boolean
+        Public Property TipoMigracion As Integer
     End Class
 
 End Namespace

@@ -34,6 +34,10 @@ Namespace EntityObjects
         Public Property MontoPago As Decimal
         Public Property IsValid As Boolean
         ''' <summary>
+        ''' Whether the CFDI was cancelled before the SAT.
+        ''' </summary>
+        Public Property Cancelado As Boolean
+        ''' <summary>
         ''' The local lodging tax (ISH) the CFDI transfers.
         ''' </summary>
         Public Property ISH As Double

@@ -57,6 +57,8 @@ namespace LORVAVEX.PROCNASA.BackgroundTask
         /// <summary>The step: MESSAGE, MESSAGEMEM, SHOWPROGRESS, PROGRESSEXPORT, SHOWRESULTS, HIDEPROGRESS, ERROR, CANCELLED, FINISHED, FINALLY...</summary>
         public string StepCustom { get; set; }
         public string StrValue { get; set; }
+        public string MssgGral { get; set; }
+        public string MssgDet { get; set; }
         public List<DictionaryEntry> DictionaryList { get; set; }
         public DataTable TableValue { get; set; }
         public string MssgError { get; set; }
