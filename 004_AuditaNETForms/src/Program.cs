@@ -44,6 +44,12 @@ namespace AuditaNET.Forms
                         new ChkSyraVan().ExecuteAssemblyBookStructure();
                         MessageBox.Show("Proceso de verificación terminado correctamente.", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information);
                         break;
+                    case "ANABD":
+                        Application.Run(new xANC110212 { CurrentSatellite = Satellite(args) });
+                        break;
+                    case "ANAB1":
+                        Application.Run(new xANC110112());
+                        break;
                     default:
                         MessageBox.Show("SyraVan.exe Opción seleccionada no existe.", "", MessageBoxButtons.OK, MessageBoxIcon.Information);
                         break;
@@ -55,5 +61,9 @@ namespace AuditaNET.Forms
                 Environment.ExitCode = 1;
             }
         }
+
+        /// <summary>A trailing "0" is the Guardata satellite; none is AuditaNET.</summary>
+        public static xANC110112.SatelliteType Satellite(string[] args) =>
+            args.Length > 3 && args[3].Trim() == "0" ? xANC110112.SatelliteType.Guardata : xANC110112.SatelliteType.AuditaNET;
     }
 }

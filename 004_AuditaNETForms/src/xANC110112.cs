@@ -30,7 +30,7 @@ namespace AuditaNET.Forms {
       public CLS_GruposNombresBAL GruposNombresBAL;
       public CLS_gMaestraBAL m_gMaestraBAL;
       public CLS_AgrupacionesBAL AgrupacionesBAL;
-      public CLS_ComprobanteBAL ComprobanteBAL;
+      public CLS_gComprobanteBAL ComprobanteBAL;
       public CLS_ReciboBAL ReciboBAL;
       public CLS_gMaestraInfo.FieldNames FieldsMaestra;
     }

@@ -22,7 +22,7 @@ namespace AuditaNET.Forms
   using LORVAVEX.MINETRA.WinForms.Common.Classes;
   using LORVAVEX.MINETRA.WinForms.eBook;
   using LORVAVEX.PROCNASA.BusinessLayer;
-  using LORVAVEX.PROCNASA.GLOBAL;
+  using static LORVAVEX.PROCNASA.GLOBAL;
   using System;
   using System.Data;
   using System.Data.SqlClient;
@@ -35,7 +35,7 @@ namespace AuditaNET.Forms
   using System.Windows.Forms;
   using System.Text.RegularExpressions;
 
-  public partial class xANC110212 : eBookGeneralRibbonForm
+  public partial class xANC110212 : LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
   {
     private void VerPDFBarButtonItem_ItemClick(object sender, ItemClickEventArgs e)
     {

@@ -28,14 +28,14 @@ namespace AuditaNET.Forms
     public partial class xANC110212 : LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
     {
         //Configuraciones a reutilizar
-        public xANC110012.SatelliteType CurrentSatellite { get; set; }
-        public xANC110012.GeneralSettings CurrentSettings { get; set; }
+        public xANC110112.SatelliteType CurrentSatellite { get; set; }
+        public xANC110112.GeneralSettings CurrentSettings { get; set; }
         public bool m_IsCancelledVisible { get; set; }
         /// <summary>
         /// Holds one entry per source name. Consultado becomes true once that source has been
         /// queried.
         /// </summary>
-        public List<OrigenStruct> OrigenesConsultados { get; set; }
+        public List<xANC110112.OrigenStruct> OrigenesConsultados { get; set; }
         public int SesionId { get; set; }
         public string stringConexionSINF { get; set; }
 
@@ -205,7 +205,7 @@ namespace AuditaNET.Forms
         /// </summary>
         private void LoadSettingsSatellite()
         {
-            if (CurrentSatellite == xANC110012.SatelliteType.Enigma)
+            if (CurrentSatellite == xANC110112.SatelliteType.Guardata)
             {
                 this.CancelarbarButtonItem.Visibility = DevExpress.XtraBars.BarItemVisibility.Always;
                 this.ValidarVsSATBarButtonItem.Visibility = DevExpress.XtraBars.BarItemVisibility.Always;
@@ -219,7 +219,7 @@ namespace AuditaNET.Forms
 
                 var generalConfig = new CLS_GeneralConfigBAL().GetGeneralConfig();
 
-                CurrentSettings = new xANC110012.GeneralSettings()
+                CurrentSettings = new xANC110112.GeneralSettings()
                 {
                     SatelliteName = "GUARDATA",
                     IdEspirit = String.IsNullOrEmpty(generalConfig.IDProyEspirit) == false ? generalConfig.IDProyEspirit : "0",
@@ -263,7 +263,7 @@ namespace AuditaNET.Forms
                 }
             }
 
-            if (CurrentSatellite == xANC110012.SatelliteType.AuditaNET)
+            if (CurrentSatellite == xANC110112.SatelliteType.AuditaNET)
             {
                 // " SAT" is appended to the current title, so each call adds it again.
                 this.Text = String.Format("{0} {1}", this.Text, "SAT");
@@ -279,7 +279,7 @@ namespace AuditaNET.Forms
 
                 var generalConfig = new CLS_GeneralConfig_BAL().GetGeneralConfigInfo();
 
-                CurrentSettings = new xANC110012.GeneralSettings()
+                CurrentSettings = new xANC110112.GeneralSettings()
                 {
                     SatelliteName = "AUDITANET",
                     IdEspirit = String.IsNullOrEmpty(generalConfig.IDProyEspirit) == false ? generalConfig.IDProyEspirit : "0",
@@ -393,7 +393,7 @@ namespace AuditaNET.Forms
 
                 CLS_PermissionBAL loadPermissions = new CLS_PermissionBAL();
 
-                if (CurrentSatellite == xANC110012.SatelliteType.AuditaNET)
+                if (CurrentSatellite == xANC110112.SatelliteType.AuditaNET)
                 {
                     LORVAVEX.PROCNASA.Classes.CLS_PERMISOS ListaPermisos = loadPermissions.GetUserPermissionsOverAuditaNet();
                     if (ListaPermisos != null)
@@ -411,7 +411,7 @@ namespace AuditaNET.Forms
 
                     }
                 }
-                if (CurrentSatellite == xANC110012.SatelliteType.Enigma)
+                if (CurrentSatellite == xANC110112.SatelliteType.Guardata)
                 {
                     LORVAVEX.PROCNASA.Classes.CLS_PERMISOS ListaPermisos = loadPermissions.GetUserPermissionsOverGuardata();
 
@@ -469,7 +469,7 @@ namespace AuditaNET.Forms
         {
             if (OrigenesConsultados.Exists(x => x.Nombre == origen) == false)
             {
-                var DataProgressStream = new OrigenStruct
+                var DataProgressStream = new xANC110112.OrigenStruct
                 {
                     Nombre = origen,
                     Consultado = false

@@ -30,6 +30,12 @@ namespace DevExpress.XtraSplashScreen
             this.formType = formType;
         }
 
+        /// <summary>A form's own manager of its wait form, as the designer creates it.</summary>
+        public SplashScreenManager(Form parentForm, Type formType, bool useFadeIn, bool useFadeOut)
+        {
+            this.formType = formType;
+        }
+
         /// <summary>The manager of the wait form that ShowForm opened.</summary>
         public static SplashScreenManager Default { get; private set; }
 

@@ -31,5 +31,18 @@ namespace AuditaNETForms.Tests
             }
             Assert.Equal("&USR &PASS CHK", SqlHelper.ExecuteScalar("SELECT PARAMETROS FROM dbMENU WHERE CAPTION = 'Verificación de tablas'", CONFIG.SystemConnectionString));
         }
+
+        [Fact]
+        public void StartOpensTheScreenOfTheOptionWithTheSatelliteOfItsTrailingZero()
+        {
+            using (var dialogs = new DialogAnswerer { CloseScreens = new[] { typeof(xANC110212), typeof(xANC110112) } })
+            {
+                Program.Main(new[] { "LORVAVEX", "xxxx", "ANABD", "0" });
+                Program.Main(new[] { "LORVAVEX", "xxxx", "ANABD" });
+                Program.Main(new[] { "LORVAVEX", "xxxx", "ANAB1" });
+                Assert.Equal(new[] { "Comprobantes fiscales", "Comprobantes fiscales SAT", "" }, dialogs.Screens);
+                Assert.Empty(dialogs.Messages);
+            }
+        }
     }
 }

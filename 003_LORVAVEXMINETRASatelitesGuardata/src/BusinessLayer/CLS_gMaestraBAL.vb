@@ -84,8 +84,11 @@ Namespace BusinessLayer
             Return gMaestraDAL.GetEntityObjectByUUID(Uuid)?.XML
         End Function
 
+        ''' <summary>
+        ''' The cancellation acknowledgement stored with the CFDI; empty when it has none.
+        ''' </summary>
         Public Function GetAcuseCancelado(Id As Integer) As String
-            Return gMaestraDAL.GetEntityObject(Id)?.AcuseCancelado
+            Return If(gMaestraDAL.GetEntityObject(Id)?.AcuseCancelado, String.Empty)
         End Function
 
         ''' <summary>
