@@ -32,8 +32,9 @@ namespace AuditaNET.Forms
             ListUuid = string.Empty;
             if (OrigenesConsultados == null)
                 OrigenesConsultados = new List<xANC110112.OrigenStruct>();
-            Origenes().ForEach(AddOrigen);
-            verifyGridLayout(Origenes().DefaultIfEmpty(OrigenSeleccionado).First());
+            List<string> origenes = Origenes();
+            origenes.ForEach(AddOrigen);
+            verifyGridLayout(origenes.DefaultIfEmpty(OrigenSeleccionado).First());
             SearchSimpleButton.PerformClick();
             bEnableEvents = true;
         }
@@ -56,7 +57,7 @@ namespace AuditaNET.Forms
                 List<string> origenes = Origenes();
                 m_gMaestraList = CurrentSettings.m_gMaestraBAL.GetEntityObjectsByPeriod(AnioSeleccionado, MonthComboBoxEdit.DateTime.Month, origenes);
                 origenes.ForEach(UpdateOrigen);
-                dtFacturasImpuestos = CurrentSettings.ShowTaxes ? CurrentSettings.m_gMaestraBAL.GetImpuestos(m_gMaestraList.Select(d => d.ID)) : null;
+                dtFacturasImpuestos = CurrentSettings.ShowTaxes ? CurrentSettings.m_gMaestraBAL.GetImpuestos(AnioSeleccionado, MonthComboBoxEdit.DateTime.Month, origenes) : null;
                 foreach (string impuesto in dtFacturasImpuestos?.Rows.Cast<DataRow>().Select(r => Convert.ToString(r["IMP"])).Distinct() ?? Enumerable.Empty<string>())
                     if (!columnasNuevas.Contains(impuesto))
                     {

@@ -45,28 +45,41 @@ Namespace BusinessLayer
         End Function
 
         ''' <summary>
-        ''' The CFDI invoiced in the month of those origins, in the order they were stored.
+        ''' The condition on gMaestra of the CFDI invoiced in the month of those origins, with its
+        ''' parameters; Nothing when there is no origin.
         ''' </summary>
-        Public Function GetEntityObjectsByPeriod(Anio As Integer, Mes As Integer, Origenes As IEnumerable(Of String)) As List(Of CLS_gMaestraInfo)
+        Private Shared Function PeriodCondition(Anio As Integer, Mes As Integer, Origenes As IEnumerable(Of String), ByRef Parameters As SqlClient.SqlParameter()) As String
             Dim Inicio As New Date(Anio, Mes, 1)
-            Dim Parameters = Origenes.Select(Function(o, i) New SqlClient.SqlParameter($"@O{i}", o)).ToList()
-            If Parameters.Count = 0 Then Return New List(Of CLS_gMaestraInfo)
-            Parameters.Add(New SqlClient.SqlParameter("@INICIO", Inicio))
-            Parameters.Add(New SqlClient.SqlParameter("@FIN", Inicio.AddMonths(1)))
-            Return gMaestraDAL.GetSimpleDatatable($"FECHA_FACTURACION >= @INICIO AND FECHA_FACTURACION < @FIN AND ORIGEN IN ({String.Join(", ", Parameters.Take(Parameters.Count - 2).Select(Function(p) p.ParameterName))})",
-                                                  Parameters.ToArray()).Rows.Cast(Of DataRow)().Select(Function(Row) gMaestraDAL.GetEntityObject(Row)).ToList()
+            Dim Lista = Origenes.Select(Function(o, i) New SqlClient.SqlParameter($"@O{i}", o)).ToList()
+            Parameters = Lista.Concat({New SqlClient.SqlParameter("@INICIO", Inicio), New SqlClient.SqlParameter("@FIN", Inicio.AddMonths(1))}).ToArray()
+            If Lista.Count = 0 Then Return Nothing
+            Return $"FECHA_FACTURACION >= @INICIO AND FECHA_FACTURACION < @FIN AND ORIGEN IN ({String.Join(", ", Lista.Select(Function(p) p.ParameterName))})"
         End Function
 
         ''' <summary>
-        ''' The federal and local taxes of the CFDI: ID (the CFDI's), IMP (the tax) and IMPORTE.
+        ''' The CFDI invoiced in the month of those origins, in the order they were stored.
         ''' </summary>
-        Public Function GetImpuestos(Ids As IEnumerable(Of Integer)) As DataTable
-            Dim Impuestos As New DataTable()
-            If Not Ids.Any() Then Return Impuestos
-            Dim Lista = String.Join(", ", Ids.Select(Function(i) i.ToString(Globalization.CultureInfo.InvariantCulture)))
-            Dim Consulta = Function(Tabla As String) LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(
-                $"SELECT ID_GMAESTRA AS ID, IMPUESTO AS IMP, SUM(IMPORTE) AS IMPORTE FROM {Tabla} WHERE ID_GMAESTRA IN ({Lista}) GROUP BY ID_GMAESTRA, IMPUESTO", ConnectionString)
-            Impuestos = Consulta("gTraslados")
+        Public Function GetEntityObjectsByPeriod(Anio As Integer, Mes As Integer, Origenes As IEnumerable(Of String)) As List(Of CLS_gMaestraInfo)
+            Dim Parameters As SqlClient.SqlParameter() = Nothing
+            Dim Condition = PeriodCondition(Anio, Mes, Origenes, Parameters)
+            If Condition Is Nothing Then Return New List(Of CLS_gMaestraInfo)
+            Return gMaestraDAL.GetSimpleDatatable(Condition, Parameters).Rows.Cast(Of DataRow)().Select(Function(Row) gMaestraDAL.GetEntityObject(Row)).ToList()
+        End Function
+
+        ''' <summary>
+        ''' The federal and local taxes of the CFDI that GetEntityObjectsByPeriod lists: ID (the
+        ''' CFDI's), IMP (the tax) and IMPORTE.
+        ''' </summary>
+        Public Function GetImpuestos(Anio As Integer, Mes As Integer, Origenes As IEnumerable(Of String)) As DataTable
+            Dim Consulta = Function(Tabla As String)
+                               Dim Parameters As SqlClient.SqlParameter() = Nothing
+                               Dim Condition = PeriodCondition(Anio, Mes, Origenes, Parameters)
+                               If Condition Is Nothing Then Return New DataTable()
+                               Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(
+                                   $"SELECT t.ID_GMAESTRA AS ID, t.IMPUESTO AS IMP, SUM(t.IMPORTE) AS IMPORTE FROM {Tabla} t INNER JOIN {CLS_gMaestraDAL.TableName} ON NUM_DOC = t.ID_GMAESTRA " &
+                                   $"WHERE NUM_DOC > 0 AND {Condition} GROUP BY t.ID_GMAESTRA, t.IMPUESTO", ConnectionString, Parameters)
+                           End Function
+            Dim Impuestos = Consulta("gTraslados")
             For Each Retencion As DataRow In Consulta("gRetenciones").Rows
                 Impuestos.Rows.Add(Retencion("ID"), $"RET_{Retencion("IMP")}", Retencion("IMPORTE"))
             Next
