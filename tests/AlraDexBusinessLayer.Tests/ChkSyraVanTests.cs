@@ -24,7 +24,12 @@ namespace AlraDexBusinessLayer.Tests
             gUsuario = CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX");
         }
 
-        public void Dispose() => Directory.Delete(folder, true);
+        public void Dispose()
+        {
+            // ChkSyraVan leaves its wait form open (the plug-in never closes it); a wait-form thread alive at unload crashes Mono.
+            DevExpress.XtraSplashScreen.SplashScreenManager.CloseForm(false);
+            Directory.Delete(folder, true);
+        }
 
         private static string[] Rows(string sql) =>
             SqlHelper.ExecuteDatatable(sql, CONFIG.SystemConnectionString).Rows.Cast<DataRow>().Select(r => string.Join("|", r.ItemArray)).ToArray();

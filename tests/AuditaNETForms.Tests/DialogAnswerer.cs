@@ -17,6 +17,7 @@ namespace AuditaNETForms.Tests
         private readonly Timer timer = new Timer { Interval = 100 };
         public readonly List<string> Messages = new List<string>();
         public readonly List<string> Screens = new List<string>();
+        private readonly HashSet<Form> closed = new HashSet<Form>();
         public DialogResult Answer { get; set; } = DialogResult.Yes;
         public string FolderPath { get; set; }
         public string FilePath { get; set; }
@@ -53,7 +54,8 @@ namespace AuditaNETForms.Tests
                     }
                     else if (CloseScreens.Contains(dialog.GetType()) && dialog.Visible)
                     {
-                        Screens.Add(dialog.Text);
+                        // A close can come before the screen's loop runs and be lost, so it is repeated; the title is kept once.
+                        if (closed.Add(dialog)) Screens.Add(dialog.Text);
                         dialog.Close();
                     }
                 }

@@ -29,6 +29,8 @@ namespace AuditaNETForms.Tests
                 Assert.Equal(new[] { "El usuario especificado no existe, favor de verificar los datos.", "SyraVan.exe Opción seleccionada no existe.",
                                      "Proceso de verificación terminado correctamente." }, dialogs.Messages);
             }
+            // ChkSyraVan leaves its wait form open (the plug-in never closes it); a wait-form thread alive at unload crashes Mono.
+            DevExpress.XtraSplashScreen.SplashScreenManager.CloseForm(false);
             Assert.Equal("&USR &PASS CHK", SqlHelper.ExecuteScalar("SELECT PARAMETROS FROM dbMENU WHERE CAPTION = 'Verificación de tablas'", CONFIG.SystemConnectionString));
         }
 
