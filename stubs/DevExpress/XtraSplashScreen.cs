@@ -41,6 +41,12 @@ namespace DevExpress.XtraSplashScreen
 
         public static void ShowForm(Form parentForm, Type formType, bool useFadeIn, bool useFadeOut, bool throwExceptionIfAlreadyOpened)
         {
+            // One wait form at a time: a second call leaves the open one in place.
+            if (Default != null && Default.IsSplashFormVisible)
+            {
+                if (throwExceptionIfAlreadyOpened) throw new InvalidOperationException("The wait form is already open.");
+                return;
+            }
             Default = new SplashScreenManager(formType, SplashFormStartPosition.CenterScreen, Point.Empty, new SplashFormProperties(), ParentFormState.Unlocked);
             Default.ShowWaitForm();
         }
