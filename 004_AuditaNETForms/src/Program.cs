@@ -14,6 +14,9 @@ namespace AuditaNET.Forms
     /// </summary>
     public static class Program
     {
+        // As on .NET, an exception that a screen's handler leaves is shown, and the screen stays open.
+        static Program() => Application.ThreadException += (s, e) => MessageBox.Show(e.Exception.Message, "SyraVan", MessageBoxButtons.OK, MessageBoxIcon.Error);
+
         [STAThread]
         public static void Main(string[] args)
         {

@@ -1,11 +1,11 @@
 // Stand-in for DevExpress: the data grid, as a DataGridView over the view's columns, with the view's events (display text,
 // unbound columns, row style, layout), a find box, export to xlsx and a print preview.
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Data;
 using System.Drawing;
-using System.Drawing.Printing;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
@@ -107,8 +107,6 @@ namespace DevExpress.XtraGrid.Views.Grid
         private bool showAutoFilterRow;
         public bool ShowAutoFilterRow { get => showAutoFilterRow; set { showAutoFilterRow = value; Changed?.Invoke(); } }
         public bool ColumnAutoWidth { get; set; } = true;
-        public bool ShowGroupPanel { get; set; } = true;
-        public bool ShowFooter { get; set; }
     }
 
     public class GridOptionsPrint
@@ -136,6 +134,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public GridView() { OptionsView.Changed = () => GridControl?.ShowFilter(OptionsView.ShowAutoFilterRow || findPanel); }
 
         private bool findPanel;
+        private readonly HashSet<object> selected = new HashSet<object>();
 
         public GridColumnCollection Columns { get; } = new GridColumnCollection();
         public DrawFocusRectStyle FocusRectStyle { get; set; }
@@ -175,6 +174,11 @@ namespace DevExpress.XtraGrid.Views.Grid
             column?.Column != null && column.UnboundType != UnboundColumnType.Bound ? Grid.Rows[rowHandle].Cells[column.Column.Index].Value : GetRowCellValue(rowHandle, column?.FieldName);
 
         public object GetFocusedRowCellValue(string fieldName) => GetRowCellValue(FocusedRowHandle, fieldName);
+
+        /// <summary>The selection is of data items, apart from the grid's highlight, which follows the focus.</summary>
+        public void SelectRow(int rowHandle) { if (GetRow(rowHandle) is object row) selected.Add(row); }
+        public void UnselectRow(int rowHandle) => selected.Remove(GetRow(rowHandle));
+        public bool IsRowSelected(int rowHandle) => selected.Contains(GetRow(rowHandle));
 
         public void DeleteRow(int rowHandle) => (GetRow(rowHandle) as DataRowView)?.Delete();
 
@@ -220,7 +224,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             var columns = Columns.Where(c => c.Column != null && c.Visible).OrderBy(c => c.Column.DisplayIndex).ToList();
             var table = new List<string[]> { columns.Select(c => c.Caption ?? c.FieldName).ToArray() };
             foreach (DataGridViewRow row in Grid.Rows)
-                if (row.Visible && (!OptionsPrint.PrintSelectedRowsOnly || row.Selected))
+                if (row.Visible && (!OptionsPrint.PrintSelectedRowsOnly || IsRowSelected(row.Index)))
                     table.Add(columns.Select(c => Convert.ToString(row.Cells[c.Column.Index].FormattedValue)).ToArray());
             return table;
         }
@@ -251,24 +255,27 @@ namespace DevExpress.XtraGrid.Views.Grid
                     using (var writer = new StreamWriter(zip.CreateEntry(part.Key).Open(), new UTF8Encoding(false))) writer.Write(part.Value);
         }
 
-        /// <summary>Shows the grid's rows in a print preview.</summary>
+        /// <summary>Shows the grid's visible rows as a printed page, in a preview window that needs no printer.</summary>
         public void ShowPrintPreview()
         {
             List<string[]> table = Table();
-            var document = new PrintDocument();
-            int next = 0;
-            document.PrintPage += (s, e) =>
+            using (var font = new Font(FontFamily.GenericSansSerif, 8))
             {
-                float y = e.MarginBounds.Top;
-                using (var font = new Font(FontFamily.GenericSansSerif, 8))
-                    while (next < table.Count && y < e.MarginBounds.Bottom)
+                int[] left = new int[table[0].Length + 1];
+                for (int c = 0; c < table[0].Length; c++) left[c + 1] = left[c] + table.Max(r => TextRenderer.MeasureText(r[c], font).Width) + 12;
+                using (var page = new Bitmap(left.Last() + 80, table.Count * (font.Height + 4) + 80))
+                using (var preview = new Form { Text = "Vista previa", Width = 900, Height = 650, AutoScroll = true, BackColor = Color.Gray })
+                {
+                    using (Graphics g = Graphics.FromImage(page))
                     {
-                        e.Graphics.DrawString(string.Join("   ", table[next++]), font, Brushes.Black, e.MarginBounds.Left, y);
-                        y += font.GetHeight(e.Graphics);
+                        g.Clear(Color.White);
+                        for (int r = 0; r < table.Count; r++)
+                            for (int c = 0; c < table[r].Length; c++) g.DrawString(table[r][c], font, Brushes.Black, 40 + left[c], 40 + r * (font.Height + 4));
                     }
-                e.HasMorePages = next < table.Count;
-            };
-            using (var preview = new PrintPreviewDialog { Document = document }) preview.ShowDialog();
+                    preview.Controls.Add(new PictureBox { Image = page, SizeMode = PictureBoxSizeMode.AutoSize });
+                    preview.ShowDialog();
+                }
+            }
         }
     }
 }
@@ -317,14 +324,18 @@ namespace DevExpress.XtraGrid
         public List<BaseView> ViewCollection { get; } = new List<BaseView>();
         public object MenuManager { get; set; }
 
+        private object source;
+
+        /// <summary>The rows given; the grid shows those that hold the find text.</summary>
         public object DataSource
         {
-            get => InnerGrid.DataSource;
+            get => source;
             set
             {
+                source = value;
                 building = true;
                 BuildColumns();
-                InnerGrid.DataSource = value;
+                InnerGrid.DataSource = filter.Text.Length == 0 || !(value is IList rows) ? value : Matching(rows);
                 building = false;
             }
         }
@@ -363,12 +374,18 @@ namespace DevExpress.XtraGrid
                     row.Cells[column.Column.Index].Value = View.UnboundValue(column, row.DataBoundItem);
         }
 
-        /// <summary>Shows only the rows with a value that holds the find text.</summary>
-        private void Filter()
+        /// <summary>Mono will not hide the row at the binding's position, so the find text binds the grid to the rows that hold it.</summary>
+        private void Filter() => DataSource = source;
+
+        /// <summary>A list of the source's kind with the rows that show a value holding the find text.</summary>
+        private IList Matching(IList rows)
         {
-            InnerGrid.CurrentCell = null;
-            foreach (DataGridViewRow row in InnerGrid.Rows)
-                row.Visible = filter.Text.Length == 0 || row.Cells.Cast<DataGridViewCell>().Any(c => Convert.ToString(c.FormattedValue).IndexOf(filter.Text, StringComparison.OrdinalIgnoreCase) >= 0);
+            var matching = (IList)Activator.CreateInstance(rows.GetType());
+            foreach (object row in rows)
+                if (View.Columns.Where(c => c.Column != null && c.Visible).Any(c => View.DisplayText(c, c.UnboundType == UnboundColumnType.Bound
+                        ? GridView.FieldValue(row, c.FieldName) : View.UnboundValue(c, row))?.IndexOf(filter.Text, StringComparison.OrdinalIgnoreCase) >= 0))
+                    matching.Add(row);
+            return matching;
         }
     }
 }

@@ -1,6 +1,10 @@
 using System;
 using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
 using AuditaNET.Forms;
+using DevExpress.XtraBars;
 using LORVAVEX.PROCNASA.DataAccess;
 using Xunit;
 using static LORVAVEX.PROCNASA.GLOBAL;
@@ -45,6 +49,30 @@ namespace AuditaNETForms.Tests
                 Assert.Equal(new[] { "Comprobantes fiscales", "Comprobantes fiscales SAT", "" }, dialogs.Screens);
                 Assert.Empty(dialogs.Messages);
             }
+        }
+
+        [Fact]
+        public void StartShowsTheErrorAScreensHandlerLeavesAndTheScreenStaysOpen()
+        {
+            bool clicked = false, openAfter = false;
+            using (var dialogs = new DialogAnswerer())
+            using (var user = new Timer { Interval = 300 })
+            {
+                // Inside the screen's loop: Carga inicial Espirit (the licence service refuses), its exception handed to the loop's
+                // handler as a click's is, then a look at the screen.
+                user.Tick += (s, e) =>
+                {
+                    if (!(Application.OpenForms.OfType<xANC110212>().FirstOrDefault() is xANC110212 screen)) return;
+                    if (clicked) { openAfter = screen.Visible; screen.Close(); return; }
+                    clicked = true;
+                    try { ((BarButtonItem)typeof(xANC110212).GetField("TrabajadoresEspiritbarButtonItem", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(screen)).PerformClick(); }
+                    catch (Exception refused) { Application.OnThreadException(refused); }
+                };
+                user.Start();
+                Program.Main(new[] { "LORVAVEX", "xxxx", "ANABD", "0" });
+                Assert.Equal(new[] { "El servicio de licencias no está disponible." }, dialogs.Messages);
+            }
+            Assert.True(openAfter);
         }
     }
 }

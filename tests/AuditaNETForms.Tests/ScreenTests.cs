@@ -72,11 +72,18 @@ namespace AuditaNETForms.Tests
 
         private int[] ListedIds => Grid.Rows.Cast<DataGridViewRow>().Select(r => ((CLS_gMaestraInfo)r.DataBoundItem).ID).ToArray();
 
+        /// <summary>Clicks the check box of each listed row whose tick differs, as the mouse does: down, up, click.</summary>
         private void Check(params int[] ids)
         {
-            var selection = Field<GridCheckBoxRowSelector>(form, "TempGridCheckMarkSelection");
+            int box = Grid.Columns["CheckMarkSelection"].Index;
             foreach (DataGridViewRow row in Grid.Rows)
-                selection.SelectRow(row.Index, ids.Contains(((CLS_gMaestraInfo)row.DataBoundItem).ID));
+                if (ids.Contains(((CLS_gMaestraInfo)row.DataBoundItem).ID) != row.Cells[box].Value is true)
+                {
+                    Rectangle cell = Grid.GetCellDisplayRectangle(box, row.Index, false);
+                    var click = new MouseEventArgs(MouseButtons.Left, 1, cell.X + cell.Width / 2, cell.Y + cell.Height / 2, 0);
+                    foreach (string handler in new[] { "OnMouseDown", "OnMouseUp", "OnMouseClick" })
+                        typeof(Control).GetMethod(handler, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(Grid, new object[] { click });
+                }
         }
 
         private void Click(string button) => Field<BarButtonItem>(form, button).PerformClick();
@@ -178,11 +185,12 @@ namespace AuditaNETForms.Tests
         [Fact]
         public void ExportsOnlyTheCheckedRowsToExcel()
         {
+            Document(4, "44444444-4444-4444-4444-444444444444", "Clientes", "D", "4", DateTime.Now, false, null);
             string book = Path.Combine(folder, "comprobantes.xlsx");
             using (new DialogAnswerer { FilePath = book })
             {
                 Open(xANC110112.SatelliteType.AuditaNET);
-                Check(2);
+                Check(2, 4);
                 Click("ExportExcelbarButtonItem");
             }
             using (ZipArchive zip = ZipFile.OpenRead(book))
@@ -190,6 +198,7 @@ namespace AuditaNETForms.Tests
             {
                 string sheet = reader.ReadToEnd();
                 Assert.Contains(Uuid2, sheet);
+                Assert.Contains("44444444-4444-4444-4444-444444444444", sheet);
                 Assert.DoesNotContain(Uuid1, sheet);
             }
         }
@@ -197,7 +206,7 @@ namespace AuditaNETForms.Tests
         [Fact]
         public void GridToolsToggleTheFilterRowAndFindPanelAndPreviewThePrint()
         {
-            using (var dialogs = new DialogAnswerer { CloseScreens = new[] { typeof(PrintPreviewDialog) } })
+            using (var dialogs = new DialogAnswerer { CloseScreens = new[] { typeof(Form) } })
             {
                 Open(xANC110112.SatelliteType.Guardata);
                 var view = Field<DevExpress.XtraGrid.Views.Grid.GridView>(form, "ImportGrid1View");
@@ -207,8 +216,22 @@ namespace AuditaNETForms.Tests
                 Click("SearchbarButtonItem");
                 Assert.False(view.IsFindPanelVisible);
                 Click("PrintPreviewbarButtonItem");
-                Assert.Single(dialogs.Screens);
+                Assert.Equal(new[] { "Vista previa" }, dialogs.Screens);
             }
+        }
+
+        [Fact]
+        public void TheFindTextHidesTheFocusedRowAndKeepsTheTicks()
+        {
+            Open(xANC110112.SatelliteType.Guardata);
+            Check(1);
+            Click("SearchbarButtonItem");
+            TextBox find = Field<TextBox>(Field<GridControl>(form, "ImportGrid2Control1"), "filter");
+            find.Text = "2222";
+            Assert.Equal(new[] { 2 }, ListedIds);
+            find.Text = "";
+            Assert.Equal(new[] { 1, 2 }, ListedIds);
+            Assert.Equal(1, ((CLS_gMaestraInfo)Field<GridCheckBoxRowSelector>(form, "TempGridCheckMarkSelection").GetSelectedRow(0)).ID);
         }
 
         [Fact]

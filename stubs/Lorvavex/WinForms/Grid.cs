@@ -23,8 +23,11 @@ namespace LORVAVEX.MINETRA.WinForms.Common
             DataGridView grid = view.GridControl.InnerGrid;
             grid.Columns.Insert(0, column);
             column.DisplayIndex = 0;
-            grid.CurrentCellDirtyStateChanged += (s, e) => { if (grid.CurrentCell?.OwningColumn == column) grid.CommitEdit(DataGridViewDataErrorContexts.Commit); };
-            grid.CellValueChanged += (s, e) => { if (e.RowIndex >= 0 && e.ColumnIndex == column.Index) grid.Rows[e.RowIndex].Selected = IsChecked(grid.Rows[e.RowIndex]); };
+            // A click toggles the edited value alone (Mono raises no dirty state for it): it counts once the edit ends.
+            grid.CellContentClick += (s, e) => { if (e.ColumnIndex == column.Index) grid.EndEdit(); };
+            grid.CellValueChanged += (s, e) => { if (e.RowIndex >= 0 && e.ColumnIndex == column.Index) Select(e.RowIndex, IsChecked(grid.Rows[e.RowIndex])); };
+            // The view keeps the selection while the find box rebinds the grid: the boxes show it again.
+            grid.DataBindingComplete += (s, e) => { foreach (DataGridViewRow row in grid.Rows) row.Cells[column.Index].Value = view.IsRowSelected(row.Index); };
         }
 
         private static bool IsChecked(DataGridViewRow row) => row.Cells["CheckMarkSelection"].Value is bool on && on;
@@ -40,7 +43,12 @@ namespace LORVAVEX.MINETRA.WinForms.Common
         {
             DataGridViewRow row = view.GridControl.InnerGrid.Rows[rowHandle];
             row.Cells[column.Index].Value = select;
-            row.Selected = select;
+            Select(rowHandle, select);
+        }
+
+        private void Select(int rowHandle, bool select)
+        {
+            if (select) view.SelectRow(rowHandle); else view.UnselectRow(rowHandle);
         }
 
         public void ClearSelection()
