@@ -25,7 +25,7 @@ Public MustInherit Class ExportFixture
         Dim ProjectsData = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data")
         If Directory.Exists(ProjectsData) Then Directory.Delete(ProjectsData, True)
         File.WriteAllText(Path.Combine(Folder, "Lorvavex.xml"), $"<CLS_Config99><Server>{Folder}</Server><DbSystem>Sistema</DbSystem><DbPass>Sistema</DbPass>" &
-                          "<DbEstuder>Sistema</DbEstuder><Username>sa</Username><Password>xxxx</Password><ProjectName>Sistema</ProjectName></CLS_Config99>")
+                          "<DbEstuder>Sistema</DbEstuder><Username>sa</Username><Password>xxxx</Password><ProjectName>Sistema</ProjectName><ProjectCode>1</ProjectCode></CLS_Config99>")
         File.WriteAllText(Path.Combine(Folder, "ConsoftCorp.xml"), "<CLS_ConfigCorp><DbConsoftDataBase>ConsoftCorp</DbConsoftDataBase></CLS_ConfigCorp>")
         Call New CLS_ConfigGralBAL().SaveConfiguration(New CLS_ConfigGralInfo With {.DirSalida = Salida, .Detalle = New List(Of CLS_ConfigGralDETInfo) From {
             New CLS_ConfigGralDETInfo With {.IdProyecto = 1, .NombreProyecto = "Proyecto 1", .RFCEmpresa = "EDE010101AB1", .NombreEmpresa = "Empresa Demo SA de CV"}}},

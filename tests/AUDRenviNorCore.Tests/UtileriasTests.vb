@@ -44,11 +44,10 @@ Public Class UtileriasTests
     End Sub
 
     <Fact>
-    Public Sub CallbackExportOfOneTypeAndOfAllTypesWalksTheDays()
+    Public Sub CallbackExportOfOneTypeAndOfAllTypesWalksTheDaysOfTheStartingProject()
         StoreReceipt(1, Uuid1, "egreso", New Date(2025, 3, 2, 10, 0, 0))
         StoreReceipt(1, Uuid2, "traslado", New Date(2025, 3, 3, 10, 0, 0))
         SignIn()
-        CLS_Utilerias.VerifySelectProject("1")
         Dim Steps As New List(Of CLS_BackgroundResponseInfo)
         Dim Finished As New ManualResetEventSlim()
         Call New CLS_Utilerias().ExportProcessXMLPDF_CALLBACK(Listen(Steps, Finished, "MESSAGE"), "", "", "Marzo", 2025, "Proveedores", New Date(2025, 3, 1), New Date(2025, 3, 3),

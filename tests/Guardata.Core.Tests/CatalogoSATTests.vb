@@ -1,6 +1,5 @@
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer.CatalogoSAT
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CatalogoSAT
-Imports LORVAVEX.PROCNASA.DataAccess
 
 Public Class CatalogoSATTests
     Inherits TestDatabase
@@ -94,17 +93,6 @@ Public Class CatalogoSATTests
         Finally
             Environment.CurrentDirectory = previous
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub StandInMapsAConnectionStringToADatabaseFile()
-        Dim relative = SqlHelper.GetDatabaseFile(SqlHelper.BuildSQLConnectionString("Data", "sa", "x", "Proyecto1"))
-        Assert.Equal(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Proyecto1.db"), relative)
-        Dim file = SqlHelper.GetDatabaseFile($"Persist Security Info=False; Integrated Security=True; Initial Catalog=Sistema; Server={Folder}")
-        Assert.Equal(Path.Combine(Folder, "Sistema.db"), file)
-        Assert.True(SqlHelper.VerifyDatabaseConnection($"Initial Catalog=Sistema; Server={Folder}"))
-        Assert.True(IO.File.Exists(file))
-        Assert.False(SqlHelper.VerifyDatabaseConnection("uid=sa;pwd=x"))
     End Sub
 
 End Class

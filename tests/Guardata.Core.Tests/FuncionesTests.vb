@@ -4,6 +4,8 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports NetLib
+Imports System.Reflection
+Imports System.Reflection.Emit
 
 Public Class FuncionesTests
     Inherits TestDatabase
@@ -70,6 +72,31 @@ Public Class FuncionesTests
     End Sub
 
     <Fact>
+    Public Sub ReferenceVersionDllIsTheNewestVersionThatTheProgramBesideTheLibraryReferences()
+        Dim bin = AppDomain.CurrentDomain.BaseDirectory
+        Dim tools = {1, 2}.Select(Function(v)
+                                      Dim name As New AssemblyName($"Herramienta.v{v}") With {.Version = New Version(v, 0)}
+                                      Dim tool = AppDomain.CurrentDomain.DefineDynamicAssembly(name, AssemblyBuilderAccess.Save, bin)
+                                      tool.DefineDynamicModule(name.Name, $"{name.Name}.dll").DefineType("Herramienta", TypeAttributes.Public).CreateType()
+                                      tool.Save($"{name.Name}.dll")
+                                      Return Assembly.LoadFile(Path.Combine(bin, $"{name.Name}.dll")).GetType("Herramienta")
+                                  End Function).ToList()
+        Dim program = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("Programa"), AssemblyBuilderAccess.Save, bin)
+        Dim main = program.DefineDynamicModule("Programa", "Programa.exe").DefineType("Programa")
+        tools.ForEach(Sub(t) main.DefineField(t.Assembly.GetName().Name, t, FieldAttributes.Public))
+        main.CreateType()
+        program.Save("Programa.exe")
+        Try
+            Assert.Equal("Herramienta.v2.dll", GetReferenceVersionDll("Programa", "Herramienta"))
+            Assert.Null(GetReferenceVersionDll("NoExiste", "Herramienta"))
+        Finally
+            For Each made In {"Programa.exe", "Herramienta.v1.dll", "Herramienta.v2.dll"}
+                IO.File.Delete(Path.Combine(bin, made))
+            Next
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SmallHelpers()
         Assert.Equal("AAA010101AAA", ParseRfcString(" AAA-010101 AAA "))
         Assert.True(gfncIsTimeValid("23:59"))
@@ -79,7 +106,6 @@ Public Class FuncionesTests
         Assert.False(gfncIsTimeValid("12-30"))
         Assert.True(SQLIsLowerThan2005("8.00.2039"))
         Assert.False(SQLIsLowerThan2005("15.0.2000"))
-        Assert.Null(GetReferenceVersionDll("NoExiste", "DevExpress"))
 
         Dim file = Path.Combine(Folder, "texto.txt")
         IO.File.WriteAllText(file, "hola")

@@ -78,10 +78,11 @@ Public Class VisoresSATTests
     End Sub
 
     <Fact>
-    Public Sub PortalViewerSaveReturnsTheNewIdAndUpdates()
+    Public Sub PortalViewerSaveInsertsAndUpdates()
         Dim bal As New CLS_VisorPortalSATBAL()
-        Dim id = bal.Save(New CLS_VisorPortalSATInfo With {.Ejercicio = 2024, .Periodo = "Enero", .Vigentes = 5, .Cancelados = 1, .Total = 6000, .TrasladadoIVA = 827.59})
-        Assert.True(id > 0)
+        ' An insert answers 0 (-1 only when the new Id were 0), as its documentation says.
+        Assert.Equal(0, bal.Save(New CLS_VisorPortalSATInfo With {.Ejercicio = 2024, .Periodo = "Enero", .Vigentes = 5, .Cancelados = 1, .Total = 6000, .TrasladadoIVA = 827.59}))
+        Dim id = bal.FindBy(New CLS_VisorPortalSATInfo With {.Periodo = "Enero"}).Single().Id
         Dim saved = bal.GetEntityObject(id)
         Assert.Equal(827.59, saved.TrasladadoIVA)
         saved.Vigentes = 6

@@ -106,13 +106,16 @@ namespace LorvavexGuarDataWS.Tests
         }
 
         [Fact]
-        public void PayrollReceipt33IsLinkedToItsMasterRow()
+        public void PayrollReceipt33OfTwoEntriesIsLinkedToAMasterRowEach()
         {
-            Import("Nomina33.xml");
-            var maestra = new CLS_gMaestraBAL().GetEntityObject(Convert.ToInt32(Scalar("SELECT NUM_DOC FROM gMaestra")));
+            DataRow row = Import("Nomina33.xml");
+            Assert.Equal("Importado ok", row["ResultMessage"]);
+            var maestra = new CLS_gMaestraBAL().GetEntityObject(Convert.ToInt32(Scalar("SELECT MIN(NUM_DOC) FROM gMaestra")));
             Assert.Equal(("Recibos de Nómina", 10000.0, 8500.0, 1500.0, "04"), (maestra.Origen, maestra.Subtotal, maestra.Total, maestra.Descuento, maestra.PeriodicidadPago));
             Assert.Equal("EMP010101AB2004220240101202401151212121" + "2CCCC4CCC8CCC000000000003", maestra.ClaveNomina);
-            Assert.Equal(maestra.ID, Convert.ToInt32(Scalar("SELECT ID_GMAESTRA FROM gRecibos")));
+            Assert.Equal(new[] { "12121212-CCCC-4CCC-8CCC-000000000003 10000.00", "12121212-CCCC-4CCC-8CCC-000000000003-1 2000.00" },
+                Rows("SELECT M.UUID, R.TOTAL_PERCEPCIONES FROM gMaestra M JOIN gRecibos R ON R.ID_GMAESTRA = M.NUM_DOC ORDER BY M.NUM_DOC").Rows.Cast<DataRow>()
+                    .Select(r => $"{r[0]} {Convert.ToDecimal(r[1]):0.00}"));
             Assert.True(File.Exists(Path.Combine(processed, "Nomina33_202401.xml")));
         }
 

@@ -241,11 +241,13 @@ Namespace BusinessLayer
 
         ''' <summary>
         ''' Moves the file into the folder, with the suffix before its extension (UUID.xml becomes
-        ''' UUID_202401.xml).
+        ''' UUID_202401.xml). A receipt of several payroll entries is moved once per entry: a file
+        ''' already moved there stays as it is.
         ''' </summary>
         Public Shared Sub Movexml(FilePath As String, ProcessedPath As String, Suffix As String)
             Directory.CreateDirectory(ProcessedPath)
             Dim Destino = Path.Combine(ProcessedPath, $"{Path.GetFileNameWithoutExtension(FilePath)}{Suffix}{Path.GetExtension(FilePath)}")
+            If Not File.Exists(FilePath) AndAlso File.Exists(Destino) Then Return
             If File.Exists(Destino) Then File.Delete(Destino)
             File.Move(FilePath, Destino)
         End Sub

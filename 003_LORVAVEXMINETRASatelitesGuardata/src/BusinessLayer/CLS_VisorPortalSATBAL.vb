@@ -47,7 +47,7 @@ Namespace BusinessLayer
         ''' Método que guarda los datos de un registro
         ''' </summary>
         ''' <param name="DataInfo">objeto que contiene los de un Visor de ingresos del portal SAT</param>
-        ''' <returns>en un insert regresa el Id nuevo; en un update el resultado de la actualización</returns>
+        ''' <returns>en un insert regresa -1 o 0; en un update el resultado de la actualización</returns>
         Public Function Save(ByVal DataInfo As CLS_VisorPortalSATInfo) As Integer
 
             Try
@@ -58,7 +58,11 @@ Namespace BusinessLayer
                 Dim result As Integer
                 'si el Id = 0 es un insert
                 If DataInfo.Id = 0 Then
-                    result = VisorSATDAL.Insert(DataInfo)
+                    If DataInfo.Id = VisorSATDAL.Insert(DataInfo) Then
+                        result = -1
+                    Else
+                        result = 0
+                    End If
                 Else 'es un update
                     ' Per the return doc, an update returns the data layer's result converted with
                     ' CInt, not the record Id.

@@ -945,10 +945,8 @@ Public Module MOD_Funciones
     Public Function GetReferenceVersionDll(ProgramCode As String, DllName As String) As String
         Try
 
-            Dim programPath As String = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
-            ' CodeBase is a URI, so GetDirectoryName gives a form like "file:\C:\App". Removing
-            ' "file:" plus the separator leaves "C:\App".
-            programPath = programPath.Replace($"file:{IO.Path.DirectorySeparatorChar}", "")
+            ' CodeBase is a URI ("file:///C:/App/x.dll"): its local path's folder is "C:\App" (on Linux "/App").
+            Dim programPath As String = IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath)
             programPath = $"{programPath}{IO.Path.DirectorySeparatorChar}{ProgramCode}.exe"
 
             If Not IO.File.Exists(programPath) Then

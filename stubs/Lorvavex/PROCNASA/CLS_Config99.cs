@@ -57,10 +57,11 @@ namespace LORVAVEX.PROCNASA.BusinessLayer
         public string LicenseObjectId { get; set; }
         public string LicenseSerial { get; set; }
 
-        /// <summary>Reads the server, databases and credentials, and builds the three connection strings from them.</summary>
+        /// <summary>Reads the server, databases, credentials and starting project, and builds the three connection strings from them.</summary>
         public void Read()
         {
             XElement root = ReadFile();
+            ProjectCode = Value(root, "ProjectCode");
             Server = Value(root, "Server");
             DbSystem = Value(root, "DbSystem");
             DbPass = Value(root, "DbPass");

@@ -23,7 +23,7 @@ namespace LORVAVEX.PROCNASA.DataAccess
         }
 
         /// <summary>The database file a connection string names: server is the folder (relative ones start at the program's folder), database the file name.</summary>
-        public static string GetDatabaseFile(string connectionString)
+        private static string GetDatabaseFile(string connectionString)
         {
             var parts = (connectionString ?? "").Split(';').Select(p => p.Split(new[] { '=' }, 2)).Where(p => p.Length == 2)
                 .ToDictionary(p => p[0].Trim().ToLowerInvariant(), p => p[1].Trim());
