@@ -14,8 +14,13 @@ namespace AuditaNET.Forms
     /// </summary>
     public static class Program
     {
-        // As on .NET, an exception that a screen's handler leaves is shown, and the screen stays open.
-        static Program() => Application.ThreadException += (s, e) => MessageBox.Show(e.Exception.Message, "SyraVan", MessageBoxButtons.OK, MessageBoxIcon.Error);
+        // As on .NET, an exception that a screen's handler leaves is shown, and the screen stays open. Under Mono this
+        // handler also holds for the wait form's thread, which the runtime aborts at the exit: that abort passes unshown.
+        static Program() => Application.ThreadException += (s, e) =>
+        {
+            if (!(e.Exception is System.Threading.ThreadAbortException))
+                MessageBox.Show(e.Exception.Message, "SyraVan", MessageBoxButtons.OK, MessageBoxIcon.Error);
+        };
 
         [STAThread]
         public static void Main(string[] args)
