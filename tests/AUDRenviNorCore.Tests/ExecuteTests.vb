@@ -1,4 +1,6 @@
+Imports AUD_RenviNorCore.BusinessLayer
 Imports AUD_RenviNorCore.Classes
+Imports AUD_RenviNorCore.Entity
 Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.PROCNASA.DataAccess
 
@@ -11,7 +13,7 @@ Public Class ExecuteTests
         Assert.True(withParameters.OK)
         Assert.Equal("Proceso terminado.", withParameters.Description)
         Dim withoutParameters = New CLS_Execute().ExecuteOption("", "LORVAVEX xxxx aa", Folder)
-        Assert.True(withoutParameters.OK)
+        Assert.False(withoutParameters.OK)
         Assert.Equal("error - No se encontraron parámetros configurados.", withoutParameters.Description)
     End Sub
 
@@ -40,6 +42,15 @@ Public Class ExecuteTests
         Assert.Equal({"Descargas de XML: 11111111-1111-1111-1111-111111111111-A-1.xml", "Descargas de PDF: 11111111-1111-1111-1111-111111111111-A-1.PDF",
                       "Descargas de XML: 22222222-2222-2222-2222-222222222222-A-1.xml", "Descargas de PDF: 22222222-2222-2222-2222-222222222222-A-1.PDF"}, bitacora)
         Assert.Contains("Terminando Proceso", messages)
+    End Sub
+
+    <Fact>
+    Public Sub OptionBBReportsAFailedExportAsNotOK()
+        ' Settings with no project to export.
+        Call New CLS_ConfigGralBAL().SaveConfiguration(New CLS_ConfigGralInfo With {.DirSalida = Salida}, Path.Combine(Folder, "Config"))
+        Dim response = New CLS_Execute().ExecuteOption("", "LORVAVEX xxxx BB", Folder)
+        Assert.False(response.OK)
+        Assert.StartsWith("error - ExportProcessXMLPDF_ConfigDET: ", response.Description)
     End Sub
 
     <Fact>

@@ -83,6 +83,28 @@ Public Class UtileriasTests
         Assert.True(File.Exists(Path.Combine(Salida, "EDE010101AB1", "2025_03-Marzo", "Proveedores", "ingreso", "XMLs", Uuid1 & ".xml")))
         Assert.Contains("Empresa RFC: EDE010101AB1", File.ReadAllText(Directory.GetFiles(Folder, "Log_*.txt").Single()))
         Assert.Equal("FINALLY", Steps.Last().StepCustom)
+
+        ' Settings with no project end in an ERROR and still a FINALLY.
+        Steps.Clear()
+        Call New CLS_Utilerias().ExportProcessXMLPDF_ConfigDET_CALLBACK(Listen(Steps, Finished), New AUD_RenviNorCore.Entity.CLS_ConfigGralInfo(), "", "", "Marzo", 2025, "",
+                                                                   New Date(2025, 3, 2), New Date(2025, 3, 2), True, False, False, "ingreso", Salida, "", "")
+        Assert.Equal({"ERROR", "FINALLY"}, Steps.Select(Function(s) s.StepCustom))
+    End Sub
+
+    <Fact>
+    Public Sub ConfigDetExportWithoutCallbackTakesAUuidListOrOneType()
+        StoreReceipt(1, Uuid1, "ingreso", New Date(2025, 3, 2, 10, 0, 0))
+        SignIn()
+        Dim config = New CLS_ConfigGralBAL().LoadConfigGral(Path.Combine(Folder, "Config"))
+        Dim utilerias As New CLS_Utilerias()
+        utilerias.ExportProcessXMLPDF_ConfigDET(config, "", "", "Marzo", 2025, "", Date.Today, Date.Today, True, False, True, "", Salida, Uuid1, "")
+        Assert.True(File.Exists(Path.Combine(Salida, "EDE010101AB1", "XMLs", Uuid1 & ".xml")))
+
+        Dim messages As New List(Of String)
+        AddHandler utilerias.AssemblyFeedBack.FeedBackSent, Sub(info) messages.Add(info.Description)
+        utilerias.ExportProcessXMLPDF_ConfigDET(config, "", "", "Marzo", 2025, "Proveedores", New Date(2025, 3, 2), New Date(2025, 3, 2), True, False, False, "ingreso", Salida, "", "")
+        Assert.True(File.Exists(Path.Combine(Salida, "EDE010101AB1", "2025_03-Marzo", "Proveedores", "ingreso", "XMLs", Uuid1 & ".xml")))
+        Assert.Contains("Proceso Finalizado", messages)
     End Sub
 
     <Fact>

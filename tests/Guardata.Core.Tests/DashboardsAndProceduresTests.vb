@@ -27,6 +27,7 @@ Public Class DashboardsAndProceduresTests
         Dim previous = Environment.CurrentDirectory
         Environment.CurrentDirectory = Folder
         Try
+            [GLOBAL].gUsuario = Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
             Dim dal As New CLS_Dashboards_DAL()
             Dim id = dal.GetOrCreateProcessIntoDashboard("PDF", New CLS_ButtonInfo With {.Prompt = "Visores SAT", .IdConfiguracion = 4, .ExeParameters = "VISORES"})
             Dim button = New CLS_Button().FindBy(New CLS_ButtonInfo With {.Prompt = "Visores SAT"}).Single()
@@ -34,6 +35,7 @@ Public Class DashboardsAndProceduresTests
             Assert.Equal(4, button.IdConfiguracion)
             Assert.Equal("&USR &PASS VISORES", button.ExeParameters)
             Assert.True(File.Exists(Path.Combine(Folder, button.IconPath)))
+            Assert.IsType(Of Byte())(SqlHelper.ExecuteScalar("SELECT ICONO_DATOS FROM dbBOTONES WHERE ID = @ID", [GLOBAL].CONFIG.SystemConnectionString, New SqlClient.SqlParameter("@ID", id)))
 
             ' A second call finds the button and keeps its icon file.
             Assert.Equal(id, dal.GetOrCreateProcessIntoDashboard("PDF", New CLS_ButtonInfo With {.Prompt = "Visores SAT", .IdConfiguracion = 4, .ExeParameters = "VISORES"}))

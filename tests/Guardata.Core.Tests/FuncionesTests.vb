@@ -18,6 +18,8 @@ Public Class FuncionesTests
         Assert.True(CheckFieldinTemplate(1, FieldType.Texto, "Cliente", templateId, "Cliente", 80) > 0)
         Assert.Equal(0, CheckFieldinTemplate(1, FieldType.Texto, "Cliente", templateId, "Cliente", 80))
         Assert.True(CheckFieldinTemplate(2, FieldType.Numero, "Importe", "Importe", templateId, "Importe", 0, 100, True, 0, "") > 0)
+        Assert.True(CheckFieldinTemplate(3, FieldType.SINO, "Pagado", "Pagado", templateId, "Pagado", 1, 100, True, 0, "") > 0)
+        Assert.Equal("3", CLS_DOC_GRL01.SimpleHelp_FindBy(New CLS_DOC_GRL01 With {.Nombre = "Pagado", .Cve_Doc = templateId}).Single().F_Obs)
 
         Assert.Equal(bookId, GetBookIdConcentrador("Ventas", conn))
         Assert.Equal("Ventas_ENC", GetHeaderTableNameConcentrador("Ventas", conn))
@@ -37,6 +39,12 @@ Public Class FuncionesTests
         CreateBook("Compras", "Compras", True, plantilla, False, conn)
         Assert.Contains("Importe", GetHeaderTableSchema("Compras").Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName))
         Assert.Equal("No ha especificado los datos de la plantilla.", Assert.Throws(Of Exception)(Function() CreateBook("Gastos", "", True, New CLS_Template, False, conn)).Message)
+
+        ' An internal book goes to the database that was asked for.
+        Dim otra = $"server={Folder};uid=sa;pwd=x;database=Otra"
+        CreateBook("Internos", "Internos", True, True, 120, otra)
+        Assert.True(New CLS_Book With {.ConnectionString = otra}.GetBook("Internos").IsInternalBook)
+        Assert.False(New CLS_Book().ChkifBookExists("Internos"))
     End Sub
 
     <Fact>
@@ -119,9 +127,11 @@ Public Class FuncionesTests
         dt.Columns.Add("Texto", GetType(String))
         dt.Columns.Add("Numero", GetType(Integer))
         dt.Columns.Add("Fecha", GetType(DateTime))
-        dt.Rows.Add(DBNull.Value, DBNull.Value, DBNull.Value)
+        dt.Columns.Add("Largo", GetType(Long))
+        dt.Columns.Add("Simple", GetType(Single))
+        dt.Rows.Add(DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value)
         Assert.Equal(1, SetNullToDefaultValues(ds))
-        Assert.Equal({".", 0, New DateTime(2000, 1, 1)}, dt.Rows(0).ItemArray)
+        Assert.Equal({".", 0, New DateTime(2000, 1, 1), 0L, 0.0F}, dt.Rows(0).ItemArray)
     End Sub
 
 End Class

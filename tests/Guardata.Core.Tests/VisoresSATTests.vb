@@ -80,9 +80,11 @@ Public Class VisoresSATTests
     <Fact>
     Public Sub PortalViewerSaveInsertsAndUpdates()
         Dim bal As New CLS_VisorPortalSATBAL()
-        ' An insert answers 0 (-1 only when the new Id were 0), as its documentation says.
-        Assert.Equal(0, bal.Save(New CLS_VisorPortalSATInfo With {.Ejercicio = 2024, .Periodo = "Enero", .Vigentes = 5, .Cancelados = 1, .Total = 6000, .TrasladadoIVA = 827.59}))
+        ' An insert answers -1 (saved) and keeps the new Id on the object.
+        Dim nuevo = New CLS_VisorPortalSATInfo With {.Ejercicio = 2024, .Periodo = "Enero", .Vigentes = 5, .Cancelados = 1, .Total = 6000, .TrasladadoIVA = 827.59}
+        Assert.Equal(-1, bal.Save(nuevo))
         Dim id = bal.FindBy(New CLS_VisorPortalSATInfo With {.Periodo = "Enero"}).Single().Id
+        Assert.Equal(id, nuevo.Id)
         Dim saved = bal.GetEntityObject(id)
         Assert.Equal(827.59, saved.TrasladadoIVA)
         saved.Vigentes = 6
@@ -106,6 +108,8 @@ Public Class VisoresSATTests
         Dim portal = New CLS_VisorPortalSATBAL().GetBookStructure("Guardata")
         Assert.Equal("VisorIngresoPortalSAT", portal.Book.Name)
         Assert.Equal(14, portal.Template.Fields.Count)
+        Assert.Equal(14, portal.Template.Fields.Select(Function(f) f.BaseField).Distinct().Count())
+        Assert.Equal(14, portal.Template.Fields.Select(Function(f) f.TabIndex).Distinct().Count())
     End Sub
 
 End Class

@@ -263,8 +263,8 @@ Public Class CLS_Utilerias
     ''' Runs the export once per configured project, one after another on the calling thread. Each
     ''' pass first makes det.IdProyecto the active project, then writes under
     ''' SelectedPath\&lt;company RFC&gt;. A UUID list takes precedence over the document type, and a
-    ''' blank type exports all four types. Any exception ends the loop silently, so FINISHED and
-    ''' FINALLY are sent only when every project completes.
+    ''' blank type exports all four types. Any exception ends the loop with an ERROR, so FINISHED is
+    ''' sent only when every project completes; FINALLY is always sent.
     ''' </summary>
     Public Sub ExportProcessXMLPDF_ConfigDET_CALLBACK(CallBack As CLS_BackgroundCallBack, ConfigGralInfo As CLS_ConfigGralInfo,
                                                     RFCReceptor As String, RFCEmisor As String, mesCon As String,
@@ -302,8 +302,10 @@ Public Class CLS_Utilerias
 
 
             CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "FINISHED", .StrValue = ""})
-            CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "FINALLY"})
         Catch ex As Exception
+            If CallBack.CancellationPending Then CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "CANCELLED"}) Else CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgError = String.Format("ExportProcessXMLPDF_ConfigDET_CALLBACK: {0}", ex.Message)})
+        Finally
+            CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "FINALLY"})
         End Try
     End Sub
 
@@ -346,8 +348,9 @@ Public Class CLS_Utilerias
     End Sub
 
     ''' <summary>
-    ''' Runs the same per-project loop with no callback. Only the all-types branch receives
-    ''' MyFeedback, which is forwarded as afb to each per-type run.
+    ''' Runs the same per-project loop with no callback. The all-types and one-type branches
+    ''' receive MyFeedback, which is forwarded as afb to each per-type run. Errors are rethrown with
+    ''' the method name as a prefix.
     ''' </summary>
     Public Function ExportProcessXMLPDF_ConfigDET(ConfigGralInfo As CLS_ConfigGralInfo,
                                                   RFCReceptor As String, RFCEmisor As String, mesCon As String,
@@ -367,12 +370,12 @@ Public Class CLS_Utilerias
                 Dim finalPath = Path.Combine(SelectedPath, RFC)
 
                 If ByUUIDscheck Then
-                    BeginProcessExportacionMasiva_XML_PDF_ByUUIDs(Nothing, mesCon, anioCon, origenCon, FIniCon, FFinCon, finalPath, _incluirXML, _incluirPDF, RFC, RFCReceptor, RFCEmisor, UUIDsmemo)
+                    BeginProcessExportacionMasiva_XML_PDF_ByUUIDs(New CLS_BackgroundCallBack(), mesCon, anioCon, origenCon, FIniCon, FFinCon, finalPath, _incluirXML, _incluirPDF, RFC, RFCReceptor, RFCEmisor, UUIDsmemo)
                 Else
                     If String.IsNullOrWhiteSpace(TipoDocumento) Then
                         exportTodosTiposComprobantes(Nothing, mesCon, anioCon, origenCon, FIniCon, FFinCon, finalPath, _incluirXML, _incluirPDF, RFC, RFCReceptor, RFCEmisor, Informacionmemo, MyFeedback)
                     Else
-                        BeginProcessExportacionMasiva_XML_PDF(Nothing, mesCon, anioCon, origenCon, FIniCon, FFinCon, TipoDocumento, finalPath, _incluirXML, _incluirPDF, RFC, RFCReceptor, RFCEmisor)
+                        BeginProcessExportacionMasiva_XML_PDF(Nothing, mesCon, anioCon, origenCon, FIniCon, FFinCon, TipoDocumento, finalPath, _incluirXML, _incluirPDF, RFC, RFCReceptor, RFCEmisor, afb:=MyFeedback)
                     End If
                 End If
             Next
@@ -380,6 +383,7 @@ Public Class CLS_Utilerias
             MyFeedback.Description = "Terminando Proceso"
             AssemblyFeedBack.SendFeedBack(MyFeedback)
         Catch ex As Exception
+            Throw New Exception($"ExportProcessXMLPDF_ConfigDET: {ex.Message}")
         End Try
     End Function
 

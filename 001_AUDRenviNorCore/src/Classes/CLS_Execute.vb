@@ -283,12 +283,10 @@ Public Class CLS_Execute
                     messageFeedback = PerformInterfaseTXT()
                     If String.IsNullOrEmpty(messageFeedback) Then
                         response.Description = "Proceso terminado."
-                        ' OK stays True even when the option returns an "error - " text, so
-                        ' callers must read Description.
                         response.OK = True
                     Else
                         response.Description = messageFeedback
-                        response.OK = True
+                        response.OK = False
                     End If
                 Case "BB"
                     messageFeedback = PerformExpMasiva()
@@ -297,7 +295,7 @@ Public Class CLS_Execute
                         response.OK = True
                     Else
                         response.Description = messageFeedback
-                        response.OK = True
+                        response.OK = False
                     End If
                 Case Else
                     Throw New Exception($"No se encontró la opción: {formatResponse}.")

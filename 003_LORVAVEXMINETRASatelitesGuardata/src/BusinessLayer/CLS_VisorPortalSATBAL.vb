@@ -58,7 +58,8 @@ Namespace BusinessLayer
                 Dim result As Integer
                 'si el Id = 0 es un insert
                 If DataInfo.Id = 0 Then
-                    If DataInfo.Id = VisorSATDAL.Insert(DataInfo) Then
+                    DataInfo.Id = VisorSATDAL.Insert(DataInfo)
+                    If DataInfo.Id > 0 Then
                         result = -1
                     Else
                         result = 0
@@ -328,7 +329,7 @@ Namespace BusinessLayer
             'Field Retenido IEPS
             objField = New CLS_Template_Fields()
             With objField
-                .BaseField = 18
+                .BaseField = 19
                 .Coord_X = 5
                 .Coord_Y = 194
                 .Description = "IEPS Retenido"
@@ -337,7 +338,7 @@ Namespace BusinessLayer
                 .isMandatory = True
                 .Letter = "E"
                 .SectionType = "E"c
-                .TabIndex = 18
+                .TabIndex = 19
                 .Unique = False
             End With
             objFieldCollection.Add(objField)

@@ -319,8 +319,7 @@ Public Module MOD_Funciones
 
         Try
 
-            ' This overload has no SINO case. That type matches nothing and returns 0 without
-            ' inserting.
+            ' SINO shares the date case and differs only in F_Obs "3".
             Select Case FieldType
                 Case FieldType.Texto
                     Dim bo As New CLS_DOC_GRL01
@@ -350,7 +349,7 @@ Public Module MOD_Funciones
                         End With
                     End If
 
-                Case FieldType.Fecha
+                Case FieldType.Fecha, FieldType.SINO
                     Dim bo As New CLS_DOC_GRL01
                     bo.Nombre = FieldName
                     bo.Cve_Doc = TemplateId
@@ -367,7 +366,7 @@ Public Module MOD_Funciones
                             .Longitud = Length
                             .Nombre = FieldName
                             .O_Dato = "1"
-                            .F_Obs = "1"
+                            .F_Obs = If(FieldType = FieldType.SINO, "3", "1")
                             .Plantilla = TemplateId
                             .Tipo_Sec = "E"
                             ' Replaces the "1" set above; Mandatory decides O_Dato.
@@ -428,10 +427,7 @@ Public Module MOD_Funciones
                 If templateId < 0 Then
                     Throw New Exception("Ocurrió un problema por lo cual no se pudo crear la plantilla.")
                 End If
-                ' The book is created with Interno False and through the system connection string,
-                ' whatever ConnectionString was passed. That parameter only drives the existence
-                ' check above.
-                Return CreateBook(BookName, Description, IsForModule, dummyTemplate, False, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Return CreateBook(BookName, Description, IsForModule, dummyTemplate, Interno, ConnectionString)
             Else
                 Throw New Exception("Ya existe un book con ese nombre.")
             End If
@@ -735,13 +731,13 @@ Public Module MOD_Funciones
                                     defaultDate = New DateTime(2000, 1, 1)
                                     If col.DataType Is Type.GetType("System.String") Then
                                         row(col.ColumnName) = "."
-                                    ElseIf col.DataType Is Type.GetType("System.Int32") Then
+                                    ElseIf col.DataType Is Type.GetType("System.Int32") OrElse col.DataType Is Type.GetType("System.Int64") OrElse col.DataType Is Type.GetType("System.Int16") Then
                                         row(col.ColumnName) = 0
                                     ElseIf col.DataType Is Type.GetType("System.DateTime") Then
                                         row(col.ColumnName) = defaultDate
                                     ElseIf col.DataType Is Type.GetType("System.Decimal") Then
                                         row(col.ColumnName) = 0.0
-                                    ElseIf col.DataType Is Type.GetType("System.Double") Then
+                                    ElseIf col.DataType Is Type.GetType("System.Double") OrElse col.DataType Is Type.GetType("System.Single") Then
                                         row(col.ColumnName) = 0.0
                                     ElseIf col.DataType Is Type.GetType("System.Boolean") Then
                                         row(col.ColumnName) = False
@@ -1085,10 +1081,10 @@ Public Module MOD_Funciones
             ' position, so DT must then follow the header table's column order.
             sqlBCopy.WriteToServer(DT)
             If folioActual > 0 Then
-                ' A current folio of 1 is read as a book with no documents yet. This includes the
-                ' 0 turned into 1 above. The counter then starts at 0, so the first new row gets
-                ' folio 1.
-                If folioActual = 1 Then
+                ' A current folio of 1 with no numbered document in the header table is a book
+                ' with no documents yet. This includes the 0 turned into 1 above. The counter then
+                ' starts at 0, so the first new row gets folio 1.
+                If folioActual = 1 AndAlso CInt(SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {0} WHERE NUM_DOC IS NOT NULL", headerTable), ConnectionString)) = 0 Then
                     folioActual = 0
                 End If
                 Dim sqlUpdateHeader As String = String.Format("DECLARE @NUM_DOC NUMERIC SET @NUM_DOC = {0} ", folioActual)

@@ -70,9 +70,10 @@ Namespace DataLayer
 
                 'Loading the appropriate icon
                 Dim btnIcon = GetResourceIconPath(iconName, buttonInfo.IconPath)
+                Dim prevIconPath = buttonInfo.IconPath
                 buttonInfo.IconPath = btnIcon
                 oId = buttonBAL.Save(buttonInfo)
-                If btnIcon <> buttonInfo.IconPath Then buttonBAL.UploadIconImageFile(oId, btnIcon, LORVAVEX.PROCNASA.GLOBAL.gUsuario.Iniciales)
+                If btnIcon <> prevIconPath Then buttonBAL.UploadIconImageFile(oId, btnIcon, LORVAVEX.PROCNASA.GLOBAL.gUsuario.Iniciales)
 
                 Return oId
             Catch ex As Exception

@@ -69,10 +69,10 @@ Namespace DataLayer.CatalogoSAT
                 ' The bundled resource is written to the same path as the download, so the steps
                 ' below do not depend on where the archive came from.
                 If Not DownloadZipCatalogo(PathFileNameZip) Then PROCNASA.BusinessLayer.CLS_FileAccess.WriteFile(PathFileNameZip, My.Resources.CatalogosSAT)
-                Dim zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(PathFileNameZip)
-                zip.ExtractAll(FolderTemp, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
-                ' Dispose comes before the delete so the archive file is no longer held open.
-                zip.Dispose()
+                ' The archive is closed before the delete, and on a failed extraction too.
+                Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(PathFileNameZip)
+                    zip.ExtractAll(FolderTemp, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+                End Using
                 If IO.File.Exists(PathFileNameZip) Then IO.File.Delete(PathFileNameZip)
                 Return True
             Catch ex As Exception
