@@ -88,9 +88,10 @@ namespace AuditaNET.Forms
             {
               StartInfo = { FileName = filename }
             };
-            process.Start();
+            // A viewer already running may take the file over, and then no new process starts.
+            bool started = process.Start();
             Thread.Sleep(3000);
-            process.WaitForExit();
+            if (started) process.WaitForExit();
             Thread.Sleep(3000);
             // Delete errors are ignored because the file may still be locked by the viewer; the
             // file then stays in Temp.
@@ -182,7 +183,7 @@ namespace AuditaNET.Forms
                     // failure is kept and raised after all rows are tried.
                     try
                     {
-                      this.splashScreenManager1.SetWaitFormCaption(string.Format("Exportando [{0} de {1}]", i, TempGridCheckMarkSelection.SelectedCount));
+                      this.splashScreenManager1.SetWaitFormCaption(string.Format("Exportando [{0} de {1}]", i + 1, TempGridCheckMarkSelection.SelectedCount));
                       this.splashScreenManager1.SetWaitFormDescription(string.Format("Exportando [{0}] ...", row.uuid));
                       string xml = CurrentSettings.m_gMaestraBAL.GetGenericXML(row.uuid);
                       // Only whitespace between a closing and an opening tag is removed, so text
@@ -293,7 +294,7 @@ namespace AuditaNET.Forms
                     if (FileInfo != null && FileInfo.Id > 0)
                     {
                       CLS_FileAccess.WriteFile(destinoAttach, FileInfo.FileData);
-                      CLS_BitacoraBAL.PushBitacora("Descargas de PDF", string.Format("{0}{1}.xml", row.Serie, row.Folio), "", 0, "Descarga OK", row.TipoComprobante, "");
+                      CLS_BitacoraBAL.PushBitacora("Descargas de PDF", string.Format("{0}{1}.pdf", row.Serie, row.Folio), "", 0, "Descarga OK", row.TipoComprobante, "");
                     }
                   }
                   else

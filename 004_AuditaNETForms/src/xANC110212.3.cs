@@ -36,23 +36,23 @@ namespace AuditaNET.Forms
                     {
                         bal.ImpuestoProductosBradevik(Total, dataTbl, this.callback);
                     }
+                }
 
-                    // When IsUpdate is set, the loading screen is hidden and the grid refreshed
-                    // even if no invoices were found or recalculated.
-                    if (IsUpdate)
+                // When IsUpdate is set, the loading screen is hidden and the grid refreshed
+                // even if no invoices were found or recalculated, or the UUID list was empty.
+                if (IsUpdate)
+                {
+                    // Realizamos el llamado
+                    callback.FireEvent(new CLS_BackgroundResponseInfo
                     {
-                        // Realizamos el llamado
-                        callback.FireEvent(new CLS_BackgroundResponseInfo
-                        {
-                            StepCustom = "HIDELOADING"
-                        });
+                        StepCustom = "HIDELOADING"
+                    });
 
-                        // Realizamos el llamado con la información del registro
-                        callback.FireEvent(new CLS_BackgroundResponseInfo
-                        {
-                            StepCustom = "UPDATEGRID"
-                        });
-                    }
+                    // Realizamos el llamado con la información del registro
+                    callback.FireEvent(new CLS_BackgroundResponseInfo
+                    {
+                        StepCustom = "UPDATEGRID"
+                    });
                 }
             }
             catch (Exception ex)

@@ -134,7 +134,7 @@ namespace AuditaNETForms.Tests
                 Click("DownLoadPDFbarButtonItem");
                 Assert.StartsWith("%PDF", File.ReadAllText(Path.Combine(folder, Uuid1 + ".PDF")));
                 Assert.Equal(new byte[] { 37, 80, 68, 70, 1, 2 }, File.ReadAllBytes(Path.Combine(folder, Uuid2 + ".PDF")));
-                Assert.Equal("B2.xml", Scalar("SELECT ARCHIVO FROM gBitacora WHERE EVENTO = 'Descargas de PDF'"));
+                Assert.Equal("B2.pdf", Scalar("SELECT ARCHIVO FROM gBitacora WHERE EVENTO = 'Descargas de PDF'"));
                 Assert.Equal(0L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM QRCodes")));
                 Assert.Equal(0, Field<GridCheckBoxRowSelector>(form, "TempGridCheckMarkSelection").SelectedCount);
                 Assert.Equal(new[] { "Archivos descargados correctamente.", "Archivos descargados correctamente." }, dialogs.Messages);
@@ -239,6 +239,7 @@ namespace AuditaNETForms.Tests
         {
             Sql("UPDATE gMaestra SET XML = @XML WHERE NUM_DOC = 1", new SqlParameter("@XML", "<Comprobante><Conceptos><Concepto ClaveProdServ=\"01010101\" Descripcion=\"Servicio\">" +
                 "<Impuestos><Traslados><Traslado Base=\"1000\" Impuesto=\"002\" TasaOCuota=\"0.160000\" Importe=\"160\"/></Traslados></Impuestos></Concepto></Conceptos></Comprobante>"));
+            Sql("UPDATE gMaestra SET UUID = '' WHERE NUM_DOC = 2");
             using (var dialogs = new DialogAnswerer { CloseScreens = new[] { typeof(xANU210010) } })
             {
                 Open(xANC110112.SatelliteType.AuditaNET);
@@ -254,6 +255,21 @@ namespace AuditaNETForms.Tests
                 Assert.Empty(dialogs.Messages);
             }
             Assert.Equal(160m, Convert.ToDecimal(Scalar("SELECT IMPORTE FROM ImpuestosProducto WHERE CLAVE_PROD_SERV = '01010101' AND IMPUESTO = '002'")));
+
+            // A document with no UUID leaves nothing to recalculate, and the wait form closes all the same.
+            using (var dialogs = new DialogAnswerer())
+            {
+                Check(2);
+                Click("ImportebarButtonItem");
+                for (int wait = 0; wait < 100 && !Field<BarButtonItem>(form, "ImportebarButtonItem").Enabled; wait++)
+                {
+                    Application.DoEvents();
+                    System.Threading.Thread.Sleep(50);
+                }
+                Application.DoEvents();
+                Assert.False(Field<DevExpress.XtraSplashScreen.SplashScreenManager>(form, "splashScreenManager1").IsSplashFormVisible);
+                Assert.Empty(dialogs.Messages);
+            }
         }
 
         [Fact]
