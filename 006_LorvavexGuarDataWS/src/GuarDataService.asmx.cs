@@ -55,23 +55,22 @@ namespace Lorvavex.GuarDataWS
                 return new CLS_GuarDataResult { HasError = true, Message = "Usuario y/o contraseña inválidos" };
             }
 
-            // Trim throws on a null argument, so a missing rfcEmpresa or xml produces a fault
-            // instead of the SendError message. A null uuid fails the same way at ToUpper further
-            // down.
-            if (string.IsNullOrEmpty(rfcEmpresa.Trim()))
+            // A missing rfcEmpresa or xml gets the SendError message; a missing uuid does not
+            // match the one in the file.
+            if (string.IsNullOrWhiteSpace(rfcEmpresa))
             {
                 return SendError("RFC empresa");
             }
 
             // IsBase64File decodes the whole payload once just to validate it. ReadDataBase64XML
             // and SaveXmlFile each decode it again later.
-            if (string.IsNullOrEmpty(xml.Trim()) || !IsBase64File(xml))
+            if (string.IsNullOrWhiteSpace(xml) || !IsBase64File(xml))
             {
                 return SendError("XML válido");
             }
 
             rfcEmpresa = rfcEmpresa.ToUpper();
-            uuid = uuid.ToUpper();
+            uuid = uuid?.ToUpper();
             // Config.xml is matched against the upper-cased RFC, so its RfcEmpresa entries must be
             // stored in upper case to be found.
             string projecTid = GetPath(rfcEmpresa, PathEnum.PROJECT_ID);
@@ -151,9 +150,8 @@ namespace Lorvavex.GuarDataWS
                 string filePath = this.SaveXmlFile(xml, fileName);
 
                 // SaveXml reads the invoice back from this file path, so the file must be written
-                // first. DeleteXmlFile runs only when SaveXml returns normally, because only
-                // GuarDataWSException is caught here; any other exception escapes the method and
-                // leaves the temporary file in place.
+                // first. Only GuarDataWSException is caught here, and it deletes the temporary
+                // file too; any other exception escapes the method and leaves the file in place.
                 this.SaveXml(rfcEmpresa, filePath);
                 // On the successful import paths Movexml has normally already moved the file to
                 // the processed folder, so the existence check in DeleteXmlFile makes this a no-op
@@ -162,6 +160,7 @@ namespace Lorvavex.GuarDataWS
             }
             catch (GuarDataWSException ex)
             {
+                this.DeleteXmlFile(uuidXML + ".xml");
                 return this.SendResult(true, ex.Message);
             }
 
@@ -297,7 +296,7 @@ namespace Lorvavex.GuarDataWS
             {
                 if (!string.IsNullOrEmpty(row["ResultMessage"].ToString()))
                 {
-                    throw new Exception(row["ResultMessage"].ToString());
+                    throw new GuarDataWSException(row["ResultMessage"].ToString());
                 }
 
                 IList<CLS_ComercioExteriorInfo> objComplementoExterior = IO.ComplementoComercioExteriorInfoFile;
@@ -858,16 +857,15 @@ namespace Lorvavex.GuarDataWS
             DataSet dtSetNomina = new DataSet();
             dtSetNomina.ReadXml(stringRead);
 
-            // uuidAux is read before the null check that follows. When CreategMaestraObject
-            // returns null, this line throws a NullReferenceException instead of the intended
-            // message.
+            // uuidAux is read before the null check that follows, so a null master object gives
+            // a null uuidAux here and the intended message below.
             CLS_gMaestraInfo GMaestraObject = CLS_IoXMLBAL.CreategMaestraObject(Row, connectionString);
-            string uuidAux = GMaestraObject.uuid;
+            string uuidAux = GMaestraObject?.uuid;
 
             cfdv3_3.Comprobante objComprobante = cfdv3_3.Comprobante.LoadFromFile(GetRowValue(Row, "FullFileName"));
             if (GMaestraObject == null)
             {
-                throw new Exception("No he podido crear el objeto gMaestraInfo");
+                throw new GuarDataWSException("No he podido crear el objeto gMaestraInfo");
             }
 
             GMaestraObject.Descuento = GetDescuento33(objComprobante);
@@ -1025,12 +1023,16 @@ namespace Lorvavex.GuarDataWS
                             GMaestraObject.uuid = string.Format("{0}-{1}", uuidAux2, numClv.ToString());
                         }
 
-                        // In this branch the id is not checked. A non-positive lastID is still
-                        // used for the comprobante and payment rows, and the file is never moved
-                        // here.
+                        // A non-positive lastID or a missing comprobante stops the import before
+                        // any payment row is written.
                         lastID = BalgMaestra.Save(GMaestraObject, GetRowValue(Row, "FullFileName"), null);
 
                         CLS_gComprobanteInfo GComprobanteObject = CLS_IoXMLBAL.CreategComprobanteObject(Row, lastID, "3.3", string.Empty);
+
+                        if (lastID <= 0 || GComprobanteObject == null)
+                        {
+                            throw new GuarDataWSException("Se ha producido un error por lo que no he podido guardar la informacion del comprobante.");
+                        }
 
                         if (numClv > 0)
                         {
@@ -1076,6 +1078,8 @@ namespace Lorvavex.GuarDataWS
                     BitacoraInfo.IdgMaestra = lastID;
                     Row["IdgMaestra"] = lastID;
                     BitacoraInfo.Message = GetRowValue(Row, "ResultMessage");
+
+                    CLS_IoXMLBAL.Movexml(GetRowValue(Row, "FullFileName"), ProcessedPath, GMaestraObject.FechaFacturacion.ToString("_yyyyMM"));
                 }
             }
             else
@@ -1090,7 +1094,7 @@ namespace Lorvavex.GuarDataWS
 
                     if (GComprobanteObject == null)
                     {
-                        throw new Exception("Se ha producido un error por lo que no he podido guardar la informacion del comprobante.");
+                        throw new GuarDataWSException("Se ha producido un error por lo que no he podido guardar la informacion del comprobante.");
                     }
 
                     BalgComprobante.Save(GComprobanteObject);

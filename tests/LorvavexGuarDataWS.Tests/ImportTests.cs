@@ -128,6 +128,7 @@ namespace LorvavexGuarDataWS.Tests
             Assert.Equal(new[] { "1 1102.00", "2 500.00" },
                 Rows("SELECT OPERACION_ID, MONTO FROM gPagos ORDER BY ID").Rows.Cast<DataRow>().Select(r => $"{r[0]} {Convert.ToDecimal(r[1]):0.00}"));
             Assert.Equal("44444444-AAAA-4AAA-8AAA-000000000009", Scalar("SELECT ID_DOCUMENTO FROM gPagosDocumentos WHERE OPERACION_ID = 2"));
+            Assert.True(File.Exists(Path.Combine(processed, "Pago33_202404.xml")));
         }
 
         [Fact]
@@ -138,6 +139,15 @@ namespace LorvavexGuarDataWS.Tests
             Assert.Equal("FOB", Scalar($"SELECT INCOTERM FROM gComercioExterior WHERE OPERACION_ID = {master}"));
             Assert.Equal("84713001", Scalar("SELECT FRACCION_ARANCELARIA FROM gMercancias"));
             Assert.Equal("S-1", Scalar("SELECT NUMERO_SERIE FROM gDescripcionesEspecificas"));
+        }
+
+        [Fact]
+        public void AFileTheReaderRejectsComesBackAsTheServicesError()
+        {
+            string file = Path.Combine(folder, "UploadFiles", "Roto.xml");
+            File.WriteAllText(file, "<Comprobante");
+            var ex = Assert.Throws<GuarDataWSException>(() => Call(new GuarDataService(), "SaveXml", "EDE010101AB1", file));
+            Assert.StartsWith("El archivo Roto.xml no es un CFDI válido", ex.Message);
         }
 
         [Fact]
