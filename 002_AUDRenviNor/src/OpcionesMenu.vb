@@ -48,7 +48,7 @@ Public Class OpcionesMenu
             frm.ShowDialog()
 
         Catch ex As Exception
-
+            MessageBox.Show($"OpcionesMenu.PerformProcess : {ex.Message}")
         End Try
     End Sub
 
@@ -134,9 +134,9 @@ Public Class OpcionesMenu
                                                   If (report Is Nothing) Then Throw New Exception("No se ha encontrado el reporte.")
 
                                                   Dim RPTFile As String
-                                                  ' The RPT folder is resolved against the process's
-                                                  ' current directory, not the executable's folder.
-                                                  RPTFile = rptBL.GetRPTFilePath(IO.Path.Combine(Environment.CurrentDirectory, "RPT"), report.Id)
+                                                  ' The RPT folder is the executable's folder's, whatever the
+                                                  ' process's current directory.
+                                                  RPTFile = rptBL.GetRPTFilePath(IO.Path.Combine(Application.StartupPath, "RPT"), report.Id)
 
                                                   If (String.IsNullOrWhiteSpace(CONFIG.UsernameEstuder)) Then
                                                       rpt = CLS_Report.LoadRPT(RPTFile, Nothing)
@@ -232,18 +232,18 @@ Public Class OpcionesMenu
                                                       CurrentEndRange = If(CurrentEndRange + BatchSize < ListOfUUIDs.Length, CurrentEndRange + BatchSize, ListOfUUIDs.Length)
                                                   Next
                                               Catch ex As Exception
-                                                  Throw New Exception($"OpcionesMenu.PeformDescargarPDFXMLTaskRamificacion_v2 : {ex.Message}{Environment.NewLine}{ex.StackTrace}")
+                                                  Throw New Exception($"OpcionesMenu.PeformDescargarPDFXMLTaskRamificacion_v2 : {ex.GetBaseException().Message}{Environment.NewLine}{ex.StackTrace}")
                                               End Try
                                           End Sub).Wait()
 
                 Catch ex As Exception
-                    Throw New Exception($"OpcionesMenu.PeformDescargarPDFXMLTaskRamificacion_v2 : {ex.Message}{Environment.NewLine}{ex.StackTrace}")
+                    Throw New Exception($"OpcionesMenu.PeformDescargarPDFXMLTaskRamificacion_v2 : {ex.GetBaseException().Message}{Environment.NewLine}{ex.StackTrace}")
                 Finally
                     GC.Collect()
+                    CloseSplash()
                 End Try
 
 
-                CloseSplash()
                 MessageBox.Show("Archivos descargados correctamente.", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
             Else
                 MessageBox.Show("Descargar PDF Cancelado", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)

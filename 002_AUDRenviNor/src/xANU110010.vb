@@ -119,16 +119,17 @@ Public Class xANU110010
     End Sub
 
     ''' <summary>
-    ''' Copies the screen into ConfigInfo. It returns Nothing when no rows exist, or when anything
-    ''' throws, including ConfigInfo being Nothing. In that last case MsgErr may stay empty, so the
-    ''' caller shows no message.
+    ''' Copies the screen into ConfigInfo. It returns Nothing when no rows exist, when the folder is
+    ''' empty, or when anything throws, including ConfigInfo being Nothing. In that last case MsgErr
+    ''' may stay empty, so the caller shows no message.
     ''' </summary>
     Public Function getPropertyFromCapture() As CLS_ConfigGralInfo
         Try
+            MsgErr = String.Empty
             Dim lstConfig_det As New List(Of CLS_ConfigGralDETInfo)
             With ConfigInfo
-                ' An empty folder only sets MsgErr. DirSalida keeps its previous value, and the
-                ' save still goes ahead when the grid has rows.
+                ' An empty folder sets MsgErr, and then nothing is returned, so the save does not go
+                ' ahead.
                 If Not String.IsNullOrWhiteSpace(DirSalidaButtonEdit.Text.Trim()) Then
                     .DirSalida = DirSalidaButtonEdit.Text.Trim()
                 Else
@@ -156,7 +157,7 @@ Public Class xANU110010
                 End If
             End With
 
-            If ConfigInfo IsNot Nothing AndAlso ConfigInfo.Detalle.Count > 0 Then
+            If ConfigInfo IsNot Nothing AndAlso ConfigInfo.Detalle.Count > 0 AndAlso String.IsNullOrEmpty(MsgErr) Then
                 Return ConfigInfo
             Else
                 Return Nothing
@@ -292,8 +293,8 @@ Public Class xANU110010
                     Exit Sub
                 End If
             Catch ex As Exception
-                ' Errors are sorted by the SQL client message text. Any other exception is dropped
-                ' here, and execution continues to GetCompaniaInfo.
+                ' Errors are sorted by the SQL client message text. Any other exception goes on to
+                ' the handler below.
                 If ex.Message.Contains("Error relacionado con la red") Then
                     DevExpress.XtraEditors.XtraMessageBox.Show(($"No se logró conectar con el proyecto [{oProject.ConfigurationName}]"))
                     Me.Cursor = Cursors.Default
@@ -304,6 +305,8 @@ Public Class xANU110010
                     Me.Cursor = Cursors.Default
                     SetProgramMessage("")
                     Exit Sub
+                Else
+                    Throw
                 End If
             End Try
 
@@ -394,6 +397,7 @@ Public Class xANU110010
             Me.Cursor = Cursors.Default
         Catch ex As Exception
             Me.Cursor = Cursors.Default
+            MessageBox.Show($"AddProjectSimpleButton_Click: {ex.Message}")
         End Try
     End Sub
 
@@ -458,11 +462,11 @@ Public Class xANU110010
 
     Private Sub DirSalidaButtonEdit_ButtonPressed(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles DirSalidaButtonEdit.ButtonPressed
         Try
-            Dim foldbrowsdial As Windows.Forms.FolderBrowserDialog = New Windows.Forms.FolderBrowserDialog
-
-            If foldbrowsdial.ShowDialog() = DialogResult.OK Then
-                DirSalidaButtonEdit.EditValue = foldbrowsdial.SelectedPath
-            End If
+            Using foldbrowsdial As Windows.Forms.FolderBrowserDialog = New Windows.Forms.FolderBrowserDialog
+                If foldbrowsdial.ShowDialog() = DialogResult.OK Then
+                    DirSalidaButtonEdit.EditValue = foldbrowsdial.SelectedPath
+                End If
+            End Using
         Catch
         End Try
     End Sub

@@ -67,6 +67,17 @@ Public Class OpcionesMenuTests
     End Sub
 
     <Fact>
+    Public Sub AFailedExportClosesTheWaitForm()
+        SqlHelper.ExecuteNonQuery("INSERT INTO SESS_VARS (SESSION_ID, NOMBRE, VALOR) VALUES ('S2', 'EXE.&UUID', 'NO-EXISTE')", [GLOBAL].CONFIG.SystemConnectionString)
+        Dim Menu As New OpcionesMenu("EXPORTAR_PDFXML_PAGOS_RAMIFICACION_SID") With {.ParameterList = New List(Of String) From {"S2"}}
+        Using Dialogs As New DialogAnswerer With {.SavePath = Path.Combine(Folder, "Save Here")}
+            Menu.PerformOption()
+            Assert.StartsWith("OpcionesMenu.PeformDescargarPDFXMLTaskRamificacion_v2 : ", Dialogs.Messages.Last())
+        End Using
+        Assert.Null(GetType(OpcionesMenu).GetField("splash", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Menu))
+    End Sub
+
+    <Fact>
     Public Sub MonthFolderAndEmployeeNumber()
         Dim Menu As New OpcionesMenu("AA")
         Assert.Equal("03-Marzo", Menu.ObtenerNombreMes(3))

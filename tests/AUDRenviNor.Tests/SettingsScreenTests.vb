@@ -39,7 +39,22 @@ Public Class SettingsScreenTests
             ClickRibbon(Screen, "GuardarBarButtonItem")
             Assert.Equal({"No se encontró el detino de salida." & vbNewLine & "No se encontraron empresas configuradas."}, Dialogs.Messages)
             Assert.True(Screen.Visible)
+            ' A second try with a folder says only what is still missing.
+            Find(Of ButtonEdit)(Screen, "DirSalidaButtonEdit").Text = Folder
+            ClickRibbon(Screen, "GuardarBarButtonItem")
+            Assert.Equal("No se encontraron empresas configuradas.", Dialogs.Messages.Last())
         End Using
+
+        ' With companies but no folder nothing is saved either.
+        Call New CLS_ConfigGralBAL().SaveConfiguration(New CLS_ConfigGralInfo With {.DirSalida = Folder, .Detalle = New List(Of CLS_ConfigGralDETInfo) From {
+            New CLS_ConfigGralDETInfo With {.IdProyecto = 1, .NombreProyecto = "Proyecto 1", .RFCEmpresa = "EDE010101AB1", .NombreEmpresa = "Empresa Demo SA de CV"}}}, Folder)
+        Using Dialogs As New DialogAnswerer(), Screen = Open(Folder)
+            Find(Of ButtonEdit)(Screen, "DirSalidaButtonEdit").Text = ""
+            ClickRibbon(Screen, "GuardarBarButtonItem")
+            Assert.Equal({"No se encontró el detino de salida."}, Dialogs.Messages)
+            Assert.True(Screen.Visible)
+        End Using
+        Assert.False(File.Exists(Path.Combine(Application.StartupPath, "Config", "ConfigInterfaseTXT.xml")))
     End Sub
 
     <Fact>
