@@ -145,10 +145,10 @@ namespace AlraDex.BusinessLayer
             }
             catch (Exception ex)
             {
-                // Rolls back only when the connections were published, so a failure inside
+                // Rolls back only when this run's connections were published, so a failure inside
                 // StartConnectionsAndTransactions, before SqlHelper.CHKConnections is set here,
-                // does not roll back.
-                if (SqlHelper.CHKConnections != null)
+                // does not roll back, even when an earlier run left its own connections there.
+                if (SqlHelper.CHKConnections == _chkConnections)
                 {
                     _chkConnections.CloseWithRollBack();
                 }
