@@ -34,6 +34,7 @@ namespace Lorvavex.GuarDataWS
         private readonly string userName = ConfigurationManager.AppSettings["UserName"];
         private readonly string password = ConfigurationManager.AppSettings["Password"];
         private readonly string FOLDER_PATH = "~/UploadFiles/XML";
+        private static readonly object SetCFDILock = new object();
 
         [WebMethod(Description = "Método para hacer una prueba de conexión")]
         [SoapHeader("spAuthenticationHeader")]
@@ -86,85 +87,88 @@ namespace Lorvavex.GuarDataWS
              * */
             license.LicenseServiceActive();
 
-            CLS_Project BalProject = new CLS_Project();
-            // This assigns static globals that every request shares. The license, connection
-            // settings and user set here stay in effect for every later call until another request
-            // overwrites them.
-            LORVAVEX.PROCNASA.GLOBAL.CONFIG = BalProject.GetConnectionStringsObject(license.GetProject(Convert.ToInt32(projecTid)));
-            LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX");
-            MemoryStream xmlBase64 = this.ReadDataBase64XML(xml);
-            DataSet dataSet = new DataSet();
-
-            /** Error al leer XML */
-            try
+            // One request at a time from here on: CONFIG and gUsuario belong to the whole process.
+            lock (SetCFDILock)
             {
-                // The DataSet is used only to read the UUID and the two RFCs before anything is
-                // written. Any parse failure is reported as an encoding error.
-                dataSet.ReadXml((Stream)xmlBase64);
+                CLS_Project BalProject = new CLS_Project();
+                // This assigns static globals that every request shares, so one request at a time
+                // sets them and imports with them; they stay in effect until the next request.
+                LORVAVEX.PROCNASA.GLOBAL.CONFIG = BalProject.GetConnectionStringsObject(license.GetProject(Convert.ToInt32(projecTid)));
+                LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX");
+                MemoryStream xmlBase64 = this.ReadDataBase64XML(xml);
+                DataSet dataSet = new DataSet();
+
+                /** Error al leer XML */
+                try
+                {
+                    // The DataSet is used only to read the UUID and the two RFCs before anything is
+                    // written. Any parse failure is reported as an encoding error.
+                    dataSet.ReadXml((Stream)xmlBase64);
+                }
+                catch (Exception)
+                {
+                    return SendResult(true, "El codificado del archivo es incorrecto");
+                }
+
+                // These lookups assume the XML has TimbreFiscalDigital, Emisor and Receptor elements
+                // with at least one row each. When one is missing, the indexer returns null and the
+                // call throws outside the try block, which reaches the caller as a SOAP fault rather
+                // than a result. Emisor and Receptor are read in the CFDI's own namespace, since a
+                // complement such as Nómina 1.2 has nodes of the same names.
+                string uuidXML = dataSet.Tables["TimbreFiscalDigital"].Rows[0]["UUID"].ToString().ToUpper();
+                string rfcEmisor = dataSet.Tables["Emisor", dataSet.Tables["Comprobante"].Namespace].Rows[0]["Rfc"].ToString().ToUpper();
+                string rfcReceptor = dataSet.Tables["Receptor", dataSet.Tables["Comprobante"].Namespace].Rows[0]["Rfc"].ToString().ToUpper();
+
+                // uuid was upper-cased above and uuidXML here, so letter case in the caller's value
+                // does not matter. Whitespace does matter.
+                if (!uuidXML.Equals(uuid))
+                {
+                    return SendError(string.Format("el UUID especificado [{0}] no correspondiente al UUID contenido en el archivo XML [{1}]", uuid, uuidXML));
+                }
+
+                // The company may be either the issuer or the receiver. The invoice is rejected only
+                // when neither RFC matches, and the comparison is done after both sides are
+                // upper-cased.
+                if (!rfcEmisor.Equals(rfcEmpresa.ToUpper()) && !rfcReceptor.Equals(rfcEmpresa))
+                {
+                    return SendError(string.Format("un XML correspondiente a la empresa: {0}", rfcEmpresa));
+                }
+
+                // The processed path is only checked here for emptiness; SaveXml fetches it again,
+                // together with the error path. A PROCESSED lookup also creates the folder as a side
+                // effect.
+                string processedPath = GetPath(rfcEmpresa, PathEnum.PROCESSED);
+
+                if (string.IsNullOrEmpty(processedPath))
+                {
+                    return SendResult(true, "Su RFC no se encuentra configurado para utilizar el servicio");
+                }
+
+                try
+                {
+                    // The file name comes from the UUID inside the XML, not from the caller's uuid
+                    // argument, although the two were already required to match. GetFullPath still
+                    // guards it against path segments.
+                    string fileName = uuidXML + ".xml";
+                    string filePath = this.SaveXmlFile(xml, fileName);
+
+                    // SaveXml reads the invoice back from this file path, so the file must be written
+                    // first. Only GuarDataWSException is caught here, and it deletes the temporary
+                    // file too; any other exception escapes the method and leaves the file in place.
+                    this.SaveXml(rfcEmpresa, filePath);
+                    // On the successful import paths Movexml has normally already moved the file to
+                    // the processed folder, so the existence check in DeleteXmlFile makes this a no-op
+                    // in that case.
+                    this.DeleteXmlFile(fileName);
+                }
+                catch (GuarDataWSException ex)
+                {
+                    this.DeleteXmlFile(uuidXML + ".xml");
+                    return this.SendResult(true, ex.Message);
+                }
+
+                return new CLS_GuarDataResult { Message = "XML guardado con éxito" };
             }
-            catch (Exception)
-            {
-                return SendResult(true, "El codificado del archivo es incorrecto");
-            }
-
-            // These lookups assume the XML has TimbreFiscalDigital, Emisor and Receptor elements
-            // with at least one row each. When one is missing, the indexer returns null and the
-            // call throws outside the try block, which reaches the caller as a SOAP fault rather
-            // than a result. Emisor and Receptor are read in the CFDI's own namespace, since a
-            // complement such as Nómina 1.2 has nodes of the same names.
-            string uuidXML = dataSet.Tables["TimbreFiscalDigital"].Rows[0]["UUID"].ToString().ToUpper();
-            string rfcEmisor = dataSet.Tables["Emisor", dataSet.Tables["Comprobante"].Namespace].Rows[0]["Rfc"].ToString().ToUpper();
-            string rfcReceptor = dataSet.Tables["Receptor", dataSet.Tables["Comprobante"].Namespace].Rows[0]["Rfc"].ToString().ToUpper();
-
-            // uuid was upper-cased above and uuidXML here, so letter case in the caller's value
-            // does not matter. Whitespace does matter.
-            if (!uuidXML.Equals(uuid))
-            {
-                return SendError(string.Format("el UUID especificado [{0}] no correspondiente al UUID contenido en el archivo XML [{1}]", uuid, uuidXML));
-            }
-
-            // The company may be either the issuer or the receiver. The invoice is rejected only
-            // when neither RFC matches, and the comparison is done after both sides are
-            // upper-cased.
-            if (!rfcEmisor.Equals(rfcEmpresa.ToUpper()) && !rfcReceptor.Equals(rfcEmpresa))
-            {
-                return SendError(string.Format("un XML correspondiente a la empresa: {0}", rfcEmpresa));
-            }
-
-            // The processed path is only checked here for emptiness; SaveXml fetches it again,
-            // together with the error path. A PROCESSED lookup also creates the folder as a side
-            // effect.
-            string processedPath = GetPath(rfcEmpresa, PathEnum.PROCESSED);
-
-            if (string.IsNullOrEmpty(processedPath))
-            {
-                return SendResult(true, "Su RFC no se encuentra configurado para utilizar el servicio");
-            }
-
-            try
-            {
-                // The file name comes from the UUID inside the XML, not from the caller's uuid
-                // argument, although the two were already required to match. GetFullPath still
-                // guards it against path segments.
-                string fileName = uuidXML + ".xml";
-                string filePath = this.SaveXmlFile(xml, fileName);
-
-                // SaveXml reads the invoice back from this file path, so the file must be written
-                // first. Only GuarDataWSException is caught here, and it deletes the temporary
-                // file too; any other exception escapes the method and leaves the file in place.
-                this.SaveXml(rfcEmpresa, filePath);
-                // On the successful import paths Movexml has normally already moved the file to
-                // the processed folder, so the existence check in DeleteXmlFile makes this a no-op
-                // in that case.
-                this.DeleteXmlFile(fileName);
-            }
-            catch (GuarDataWSException ex)
-            {
-                this.DeleteXmlFile(uuidXML + ".xml");
-                return this.SendResult(true, ex.Message);
-            }
-
-            return new CLS_GuarDataResult { Message = "XML guardado con éxito" };
         }
 
         /// <summary>
