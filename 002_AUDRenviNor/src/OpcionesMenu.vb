@@ -134,7 +134,7 @@ Public Class OpcionesMenu
                                                   If (report Is Nothing) Then Throw New Exception("No se ha encontrado el reporte.")
 
                                                   Dim RPTFile As String
-                                                  ' The RPT folder is the executable's folder's, whatever the
+                                                  ' The RPT folder is beside the executable, whatever the
                                                   ' process's current directory.
                                                   RPTFile = rptBL.GetRPTFilePath(IO.Path.Combine(Application.StartupPath, "RPT"), report.Id)
 
