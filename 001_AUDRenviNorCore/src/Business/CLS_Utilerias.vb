@@ -48,15 +48,15 @@ Public Class CLS_Utilerias
     ''' the table or the row is missing.
     ''' </summary>
     Public Shared Function GetProjectsMultiProjectByRFC(RFC As String) As List(Of Integer)
-        Dim FilePatdConfig As String = Path.Combine(Environment.CurrentDirectory, "Temp")
-        FilePatdConfig = Path.Combine(FilePatdConfig, "empresasConfig.xml")
+        Dim FilePathConfig As String = Path.Combine(Environment.CurrentDirectory, "Temp")
+        FilePathConfig = Path.Combine(FilePathConfig, "empresasConfig.xml")
 
         Dim ConfigMultiProject As DataSet = Nothing
-        If Not File.Exists(FilePatdConfig) Then
+        If Not File.Exists(FilePathConfig) Then
             Return New List(Of Integer)
         Else
             ConfigMultiProject = New DataSet()
-            ConfigMultiProject.ReadXml(FilePatdConfig)
+            ConfigMultiProject.ReadXml(FilePathConfig)
         End If
         If ConfigMultiProject Is Nothing OrElse ConfigMultiProject.Tables.Count <= 0 Then Return New List(Of Integer)
         If Not ConfigMultiProject.Tables.Contains("COMPANIES") Then Return New List(Of Integer)
@@ -65,11 +65,11 @@ Public Class CLS_Utilerias
         Dim ConfigMultiCompany As DataRow = ConfigMultiProject.Tables("COMPANIES").Select(String.Format("RFC='{0}'", RFC)).FirstOrDefault()
         If ConfigMultiCompany Is Nothing Then Return New List(Of Integer)
 
-        For Each dt As DataColumn In ConfigMultiCompany.Table.Columns
+        For Each column As DataColumn In ConfigMultiCompany.Table.Columns
             ' IndexOf is case-sensitive, so only columns spelled with a capital "S" count.
-            If dt.ColumnName.IndexOf("Semestre") >= 0 Then
-                If Not IsDBNull(ConfigMultiCompany(dt)) Then
-                    SemestersByYear.Add(Convert.ToInt32(ConfigMultiCompany(dt)))
+            If column.ColumnName.IndexOf("Semestre") >= 0 Then
+                If Not IsDBNull(ConfigMultiCompany(column)) Then
+                    SemestersByYear.Add(Convert.ToInt32(ConfigMultiCompany(column)))
                 End If
             End If
         Next
@@ -84,21 +84,21 @@ Public Class CLS_Utilerias
     ''' config file or no mapped project, and in that case CONFIG is left unchanged.
     ''' </summary>
     Public Shared Function VerifySelectProject(mes As Integer, anio As Integer, RFC As String) As String
-        Dim FilePatdConfig As String = Path.Combine(Environment.CurrentDirectory, "Temp")
-        FilePatdConfig = Path.Combine(FilePatdConfig, "empresasConfig.xml")
+        Dim FilePathConfig As String = Path.Combine(Environment.CurrentDirectory, "Temp")
+        FilePathConfig = Path.Combine(FilePathConfig, "empresasConfig.xml")
 
         Dim ConfigMultiProject As DataSet = Nothing
-        If Not File.Exists(FilePatdConfig) Then
+        If Not File.Exists(FilePathConfig) Then
             Return ""
         Else
             ConfigMultiProject = New DataSet()
-            ConfigMultiProject.ReadXml(FilePatdConfig)
+            ConfigMultiProject.ReadXml(FilePathConfig)
         End If
 
         Dim ProjectId As Integer = GetProjectId(mes, anio, RFC, ConfigMultiProject)
         If ProjectId <= 0 Then Return ""
 
-        Dim Proj As CHK_NET.EntityObjects.CLS_ProjectInfo = New CLS_Project().GetProjectFromSys(Convert.ToInt32(ProjectId))
+        Dim Proj As CHK_NET.EntityObjects.CLS_ProjectInfo = New CLS_Project().GetProjectFromSys(ProjectId)
         ' A project missing from the local project file is fetched from the license web service.
         ' If neither source has it, an exception is thrown. Projects from the service get IdSerial
         ' 0 and an empty LicenseSerial.
@@ -234,11 +234,11 @@ Public Class CLS_Utilerias
         Try
             Dim ConfigGralDAL As New CLS_ConfigGralDAL
             Dim ds As New DataSet(GralConfigName)
-            Dim FilePatdConfig As String = Path.Combine(FullFileName, FileName)
+            Dim FilePathConfig As String = Path.Combine(FullFileName, FileName)
 
             Dim ConfigGralInfo As New CLS_ConfigGralInfo
-            If File.Exists(FilePatdConfig) Then
-                ds.ReadXml(FilePatdConfig)
+            If File.Exists(FilePathConfig) Then
+                ds.ReadXml(FilePathConfig)
                 If ds IsNot Nothing AndAlso ds.Tables.Count > 0 AndAlso ds.Tables(GralConfigName).Rows.Count > 0 Then
                     ' Only the first row of the first table is used as the general settings.
                     ConfigGralInfo = ConfigGralDAL.GetEntityObject(ds.Tables(0).Rows(0))
@@ -278,8 +278,7 @@ Public Class CLS_Utilerias
                 ' loop reads company data.
                 VerifySelectProject(det.IdProyecto)
                 Dim objCAM As New CLS_CompaniaBAL
-                Dim CompaniasInfo As New CLS_CompaniaInfo
-                CompaniasInfo = objCAM.GetCompaniaInfo
+                Dim CompaniasInfo As CLS_CompaniaInfo = objCAM.GetCompaniaInfo
                 Dim RFC As String = CompaniasInfo.Rfc
                 Dim finalPath = Path.Combine(SelectedPath, RFC)
 
@@ -323,8 +322,7 @@ Public Class CLS_Utilerias
                                             )
         Try
             Dim objCAM As New CLS_CompaniaBAL
-            Dim CompaniasInfo As New CLS_CompaniaInfo
-            CompaniasInfo = objCAM.GetCompaniaInfo
+            Dim CompaniasInfo As CLS_CompaniaInfo = objCAM.GetCompaniaInfo
             Dim RFC As String = CompaniasInfo.Rfc
             Dim finalPath = Path.Combine(SelectedPath, RFC)
 
@@ -364,8 +362,7 @@ Public Class CLS_Utilerias
             For Each det In ConfigGralInfo.Detalle
                 VerifySelectProject(det.IdProyecto)
                 Dim objCAM As New CLS_CompaniaBAL
-                Dim CompaniasInfo As New CLS_CompaniaInfo
-                CompaniasInfo = objCAM.GetCompaniaInfo
+                Dim CompaniasInfo As CLS_CompaniaInfo = objCAM.GetCompaniaInfo
                 Dim RFC As String = CompaniasInfo.Rfc
                 Dim finalPath = Path.Combine(SelectedPath, RFC)
 
@@ -517,7 +514,7 @@ Public Class CLS_Utilerias
                                 ' A failed XML export is swallowed, and the entry keeps
                                 ' XML_Descargado = False in the results table.
                                 Try
-                                    CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = $"{uuid.ToUpper} -{"Exportando XML"}"})
+                                    CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = $"{uuid.ToUpper} -Exportando XML"})
                                     ExportXMLFile(finalPath, gMaestraInfo, CONFIG.CONN_STRING_BOOK)
                                     drR("XML_Descargado") = True
                                     XML_Descargados += 1
@@ -526,7 +523,7 @@ Public Class CLS_Utilerias
                             End If
                             If incluirPDF Then
                                 Try
-                                    CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = $"{uuid.ToUpper} -{"Exportando PDF"}"})
+                                    CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = $"{uuid.ToUpper} -Exportando PDF"})
                                     ExportPDFFile(finalPath, gMaestraInfo, CONFIG.CONN_STRING_BOOK)
                                     drR("PDF_Descargado") = True
                                     PDF_Descargados += 1
@@ -544,8 +541,8 @@ Public Class CLS_Utilerias
                 ' The results table has one row per input line, in input order, including blank
                 ' and not-found lines.
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "SHOWRESULTS", .TableValue = dtResult})
-                CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "PROGRESSEXPORT", .DictionaryList = New List(Of DictionaryEntry) From {New DictionaryEntry("Progreso", Contador), New DictionaryEntry("Total", UUIDsArr.Count)}, .StrValue = String.Format("Proceso Finalizado")})
-                CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = String.Format("Proceso Finalizado")})
+                CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "PROGRESSEXPORT", .DictionaryList = New List(Of DictionaryEntry) From {New DictionaryEntry("Progreso", Contador), New DictionaryEntry("Total", UUIDsArr.Count)}, .StrValue = "Proceso Finalizado"})
+                CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = "Proceso Finalizado"})
             Catch ex As Exception
                 ' Hides the progress bar, then rethrows so the outer handler can report CANCELLED
                 ' or ERROR.
@@ -658,7 +655,6 @@ Public Class CLS_Utilerias
                         AssemblyFeedBack.SendFeedBack(afb)
                     End If
 
-                    DTTMP = New DataTable
                     DTTMP = (New CLS_gMaestraSAT_BAL With {.ConnectionString = ConnectionStringModified}).GetEntityObjectsbyExport_XML_PDF_DaybyDay_FHA_ALTA(Mes, Anio, False, New CLS_gMaestraSATFieldNames, Origen, Fecha, TipoComprobante, RFCEmisor, RFCReceptor, ConnectionStringModified)
                     If DTTMP IsNot Nothing AndAlso DTTMP.Rows.Count > 0 Then
                         ' The output folder is rebuilt only the first time a month yields rows.
@@ -715,9 +711,8 @@ Public Class CLS_Utilerias
                         ' Each row is reloaded in full by its Num_Doc ID, using the connection of
                         ' that day's project.
                         DTTMP.AsEnumerable.ToList().ForEach(Sub(a As DataRow)
-                                                                Dim gMaestraInfo As CLS_gMaestraInfo = Nothing
                                                                 Dim id As Integer = Convert.ToInt32(a("Num_Doc"))
-                                                                gMaestraInfo = (New CLS_gMaestraSAT_BAL With {.ConnectionString = ConnectionStringModified}).GetEntityObjects(id)
+                                                                Dim gMaestraInfo As CLS_gMaestraInfo = (New CLS_gMaestraSAT_BAL With {.ConnectionString = ConnectionStringModified}).GetEntityObjects(id)
                                                                 Dim MessageLine As String = String.Format("Exportando [{0} de {1}] UUID: {2}", ContadorLog, DTTMP.Rows.Count, gMaestraInfo.uuid)
                                                                 If CallBack IsNot Nothing Then
                                                                     CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = MessageLine})
@@ -740,7 +735,7 @@ Public Class CLS_Utilerias
                                                                             End Try
                                                                         End If
                                                                         If CallBack IsNot Nothing Then
-                                                                            CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = $"{MessageLine} -{"Exportando XML"}"})
+                                                                            CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = $"{MessageLine} -Exportando XML"})
                                                                         Else
                                                                             afb.Caption = "Procesando"
                                                                             afb.Description = $"{MessageLine} -Exportando XML"
@@ -765,7 +760,7 @@ Public Class CLS_Utilerias
                                                                             End Try
                                                                         End If
                                                                         If CallBack IsNot Nothing Then
-                                                                            CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = $"{MessageLine} -{"Exportando PDF"}"})
+                                                                            CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = $"{MessageLine} -Exportando PDF"})
                                                                         Else
                                                                             afb.Caption = "Procesando"
                                                                             afb.Description = $"{MessageLine} -Exportando PDF"
@@ -799,7 +794,7 @@ Public Class CLS_Utilerias
                             AssemblyFeedBack.SendFeedBack(afb)
                         End If
                         If CallBack IsNot Nothing Then
-                            CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGEMEM", .StrValue = String.Format("Procesando información {0} - 0 Registros descargados", strFechaRegistroProcess, 0)})
+                            CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGEMEM", .StrValue = String.Format("Procesando información {0} - 0 Registros descargados", strFechaRegistroProcess)})
                         Else
                             afb.Caption = "Procesando"
                             afb.Description = String.Format("Procesando información {0} - 0 Registros descargados", strFechaRegistroProcess)
@@ -815,7 +810,7 @@ Public Class CLS_Utilerias
                 ' of a multi-type run.
                 If isthelast OrElse Not isMulti Then
                     If CallBack IsNot Nothing Then
-                        CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "PROGRESSEXPORT", .DictionaryList = New List(Of DictionaryEntry) From {New DictionaryEntry("Progreso", If(isMulti, Contador + ((Dias + 1) * numVuelta), Contador)), New DictionaryEntry("Total", If(isMulti, (Dias + 1) * 4, Dias + 1))}, .StrValue = If(isMulti, String.Format("{0} {1}", TipoComprobante, String.Format("Proceso Finalizado")), String.Format("Proceso Finalizado"))})
+                        CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "PROGRESSEXPORT", .DictionaryList = New List(Of DictionaryEntry) From {New DictionaryEntry("Progreso", If(isMulti, Contador + ((Dias + 1) * numVuelta), Contador)), New DictionaryEntry("Total", If(isMulti, (Dias + 1) * 4, Dias + 1))}, .StrValue = If(isMulti, String.Format("{0} {1}", TipoComprobante, "Proceso Finalizado"), "Proceso Finalizado")})
                     Else
                         afb.Caption = "Procesando"
                         afb.Description = $"{TipoComprobante} Proceso Finalizado"
@@ -831,7 +826,7 @@ Public Class CLS_Utilerias
                     AssemblyFeedBack.SendFeedBack(afb)
                 End If
                 If CallBack IsNot Nothing Then
-                    CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = String.Format("Proceso Finalizado")})
+                    CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGE", .StrValue = "Proceso Finalizado"})
                 Else
                     afb.Caption = "Procesando"
                     afb.Description = "Proceso Finalizado"
@@ -884,17 +879,17 @@ Public Class CLS_Utilerias
         Try
             ' This order sets numVuelta, which is the progress offset for each type. The last
             ' entry ("traslado") is the run that sends the final progress event.
-            Dim TiposComprobates() As String = "ingreso,egreso,pago,traslado".Split(",")
+            Dim TiposComprobantes() As String = "ingreso,egreso,pago,traslado".Split(",")
             Dim TipoOrigin As String = If(String.IsNullOrWhiteSpace(Origen), "Proveedores", Origen)
-            If (TiposComprobates IsNot Nothing AndAlso TiposComprobates.Count > 0) And (TipoOrigin IsNot Nothing AndAlso TipoOrigin.Count > 0) Then
-                Dim Informacionsmemo As String = String.Empty
+            If (TiposComprobantes IsNot Nothing AndAlso TiposComprobantes.Count > 0) And (TipoOrigin IsNot Nothing AndAlso TipoOrigin.Count > 0) Then
+                Dim Results As String = String.Empty
                 Dim TypeCount As Integer = 1
-                For Each tipo In TiposComprobates
+                For Each tipo In TiposComprobantes
                     ' The first type gets an empty results value and the later types get
                     ' Informacionmemo. isMulti is always True here, and isthelast is True only for
                     ' the fourth type.
-                    BeginProcessExportacionMasiva_XML_PDF(CallBack, Mes, Anio, TipoOrigin, FechaInicial, FechaFinal, tipo, finalPath, incluirXML, incluirPDF, RFC, RFCReceptor, RFCEmisor, Informacionsmemo, True, If(TypeCount = (TiposComprobates.Count), True, False), (TypeCount - 1), afb)
-                    Informacionsmemo = Informacionmemo
+                    BeginProcessExportacionMasiva_XML_PDF(CallBack, Mes, Anio, TipoOrigin, FechaInicial, FechaFinal, tipo, finalPath, incluirXML, incluirPDF, RFC, RFCReceptor, RFCEmisor, Results, True, TypeCount = TiposComprobantes.Count, (TypeCount - 1), afb)
+                    Results = Informacionmemo
                     TypeCount += 1
                 Next
             End If
@@ -975,19 +970,17 @@ Public Class CLS_Utilerias
     Private Sub ExportPDFFile(filePath As String, gMaestraInfo As CLS_gMaestraInfo, ConnectionString As String)
         Try
             If Not String.IsNullOrEmpty(filePath) Then
-                Dim ReportBA_BAL As New CLS_ReportBAL() With {.ConnectionString = ConnectionString}
-                Dim myReportInfo As CLS_ReportInfo = ReportBA_BAL.GetReport(ReportNamegComprobante)
-                Dim myReportInfoRecibos As CLS_ReportInfo = ReportBA_BAL.GetReport(ReportNamegRecibos)
-                Dim FullRPTFileNameRecibos As String = ReportBA_BAL.GetRPTFilePath(Path.Combine(Environment.CurrentDirectory, "RPT"), myReportInfoRecibos.Id)
-                Dim FullRPTFileName As String = ReportBA_BAL.GetRPTFilePath(Path.Combine(Environment.CurrentDirectory, "RPT"), myReportInfo.Id)
+                Dim ReportBAL As New CLS_ReportBAL() With {.ConnectionString = ConnectionString}
+                Dim myReportInfo As CLS_ReportInfo = ReportBAL.GetReport(ReportNamegComprobante)
+                Dim myReportInfoRecibos As CLS_ReportInfo = ReportBAL.GetReport(ReportNamegRecibos)
+                Dim FullRPTFileNameRecibos As String = ReportBAL.GetRPTFilePath(Path.Combine(Environment.CurrentDirectory, "RPT"), myReportInfoRecibos.Id)
+                Dim FullRPTFileName As String = ReportBAL.GetRPTFilePath(Path.Combine(Environment.CurrentDirectory, "RPT"), myReportInfo.Id)
                 ' Leer RPT de la base de datos
-                Dim ReportPdfRbNm As CrystalDecisions.CrystalReports.Engine.ReportDocument = Nothing
-                Dim ReportPdfRbNmRecibos As CrystalDecisions.CrystalReports.Engine.ReportDocument = Nothing
-                ' ReportPdfRbNm receives the file resolved from ReportNamegRecibos, and
-                ' ReportPdfRbNmRecibos receives the file from ReportNamegComprobante. The
-                ' comparison is exact and case-sensitive, and the space is trimmed only on the
+                Dim ReportPdfRecibos As CrystalDecisions.CrystalReports.Engine.ReportDocument = Nothing
+                Dim ReportPdfComprobantes As CrystalDecisions.CrystalReports.Engine.ReportDocument = Nothing
+                ' The comparison is exact and case-sensitive, and the space is trimmed only on the
                 ' record side.
-                If String.Equals(gMaestraInfo.Origen.Trim(), "Recibos de Nómina".Trim()) Then ReportPdfRbNm = CLS_Report.LoadRPT(FullRPTFileNameRecibos, Nothing) Else ReportPdfRbNmRecibos = CLS_Report.LoadRPT(FullRPTFileName, Nothing)
+                If String.Equals(gMaestraInfo.Origen.Trim(), "Recibos de Nómina") Then ReportPdfRecibos = CLS_Report.LoadRPT(FullRPTFileNameRecibos, Nothing) Else ReportPdfComprobantes = CLS_Report.LoadRPT(FullRPTFileName, Nothing)
 
                 Dim fileNamePDF = $"{gMaestraInfo.uuid}.PDF"
 
@@ -1005,21 +998,21 @@ Public Class CLS_Utilerias
                 gComprobanteBAL.ConnectionString = ConnectionString
                 gComprobanteBAL.m_gComprobanteDAL.ConnectionString = ConnectionString
                 Dim ReportEscoger As CrystalDecisions.CrystalReports.Engine.ReportDocument = Nothing
-                If String.Equals(gMaestraInfo.Origen.Trim(), "Recibos de Nómina".Trim()) Then ReportEscoger = ReportPdfRbNm Else ReportEscoger = ReportPdfRbNmRecibos
+                If String.Equals(gMaestraInfo.Origen.Trim(), "Recibos de Nómina") Then ReportEscoger = ReportPdfRecibos Else ReportEscoger = ReportPdfComprobantes
                 ' The report takes a single receipt ID per export, passed as text.
                 ReportEscoger.SetParameterValue("@gMaestraIds", gMaestraInfo.ID.ToString)
                 ReportEscoger.ExportToDisk(CrystalDecisions.[Shared].ExportFormatType.PortableDocFormat, FullNamePDF)
                 CLS_Bitacora_BAL.pushBitacoraSAT("Descargas de PDF", $"{gMaestraInfo.uuid}-{gMaestraInfo.Serie}-{gMaestraInfo.Folio}.PDF", "", 0, "Descarga OK", gMaestraInfo.Origen, "")
                 ' Both report slots are checked because only one of them was loaded.
-                If Not ReportPdfRbNm Is Nothing Then
-                    ReportPdfRbNm.Close()
-                    ReportPdfRbNm.Dispose()
-                    ReportPdfRbNm = Nothing
+                If Not ReportPdfRecibos Is Nothing Then
+                    ReportPdfRecibos.Close()
+                    ReportPdfRecibos.Dispose()
+                    ReportPdfRecibos = Nothing
                 End If
-                If Not ReportPdfRbNmRecibos Is Nothing Then
-                    ReportPdfRbNmRecibos.Close()
-                    ReportPdfRbNmRecibos.Dispose()
-                    ReportPdfRbNmRecibos = Nothing
+                If Not ReportPdfComprobantes Is Nothing Then
+                    ReportPdfComprobantes.Close()
+                    ReportPdfComprobantes.Dispose()
+                    ReportPdfComprobantes = Nothing
                 End If
             End If
         Catch ex As Exception

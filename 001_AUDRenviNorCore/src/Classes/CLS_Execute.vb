@@ -257,7 +257,6 @@ Public Class CLS_Execute
             Dim formatResponse As String
 
             CurrentDirectory = Path
-            Dim fb As New LORVAVEX.PROCNASA.BusinessLayer.CLS_AssemblyManager.FeedBackInfo
 
             'First login
             Dim userAccount As String = parameters(0)
@@ -319,7 +318,6 @@ Public Class CLS_Execute
 
         Try
             Initialize()
-            Dim fb As New LORVAVEX.PROCNASA.BusinessLayer.CLS_AssemblyManager.FeedBackInfo
             If IsNothing(ParameterList) OrElse ParameterList.Count <= 0 Then
                 Response = "error - No se encontraron parámetros configurados."
             End If
