@@ -28,14 +28,14 @@ Public Class OpcionesMenu
                     ' The session ID is the first parameter; with no parameters this option
                     ' does nothing.
                     If Not (ParameterList Is Nothing) AndAlso (ParameterList.Count > 0) Then
-                        PeformDescargarPDFXMLTaskRamificacion_v2("", ParameterList.Item(0).ToString())
+                        PeformDescargarPDFXMLTaskRamificacion_v2("", ParameterList.Item(0))
                     End If
                 Case Is = "TEST"
                     ' initialize the classes we need
                     Dim execute = New CLS_Execute
                     execute.ExecuteOption("", "LORVAVEX xxxx BB", AppDomain.CurrentDomain.BaseDirectory)
                 Case Else
-                    MessageBox.Show(String.Format("KioskoProveedores_InterfaseTXT.exe Opción seleccionada no existe."), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    MessageBox.Show("KioskoProveedores_InterfaseTXT.exe Opción seleccionada no existe.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End Select
         Catch ex As Exception
             MessageBox.Show("CheckAndPerformAppParams :" & ex.Message & vbNewLine & ex.StackTrace)
@@ -56,7 +56,7 @@ Public Class OpcionesMenu
     Private Sub PeformDescargarPDFXMLTaskRamificacion_v2(ByVal UUID As String, ByVal SessionID As String)
         Try
 
-            Dim result = MessageBox.Show(String.Format("¿Desea exportar los XMLs y PDFs seleccionados?."), "", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+            Dim result = MessageBox.Show("¿Desea exportar los XMLs y PDFs seleccionados?.", "", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If result <> DialogResult.Yes Then
                 Return
             End If
@@ -118,13 +118,13 @@ Public Class OpcionesMenu
                                                   Dim Info As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_gMaestraInfo
                                                   Dim rpt As CrystalDecisions.CrystalReports.Engine.ReportDocument
                                                   'Obtener la información de un registro
-                                                  Info = qryGMSAT.GetEntityObjectsByUUID(ListOfUUIDs(0).ToString, fields)
+                                                  Info = qryGMSAT.GetEntityObjectsByUUID(ListOfUUIDs(0), fields)
 
                                                   Dim rptBL As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_ReportBAL
                                                   Dim report As LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_ReportInfo
 
                                                   'Obtener el reporte de los recibos de nómina
-                                                  If (Info.Origen.Trim.Equals("Recibos de Nómina".Trim)) Then
+                                                  If (Info.Origen.Trim.Equals("Recibos de Nómina")) Then
                                                       report = rptBL.GetReport("GetRecibosSAT")
                                                       'Obtener el reporte de los comprobantes
                                                   Else
@@ -175,7 +175,7 @@ Public Class OpcionesMenu
                                                                                         ' the second, so such records exported within the
                                                                                         ' same second share one folder.
                                                                                         If String.IsNullOrEmpty(Info.RFCReceptor) OrElse String.IsNullOrEmpty(Info.RazonSocialReceptor) OrElse String.IsNullOrEmpty(Info.uuid) Then
-                                                                                            directory = $"{dirPath}/{$"Export_{DateTime.Now.ToString("yyyy-MM-dd_HH-mm-ss")}"}"
+                                                                                            directory = $"{dirPath}/Export_{DateTime.Now.ToString("yyyy-MM-dd_HH-mm-ss")}"
                                                                                         Else
                                                                                             Dim NombreMes As String = ObtenerNombreMes(Info.FechaPago.Month)
                                                                                             ' LoadXml throws if the content is not well-formed

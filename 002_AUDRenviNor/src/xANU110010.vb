@@ -257,12 +257,12 @@ Public Class xANU110010
 
             ' These are the texts the lookup shows for a null value. The first is the Spanish one
             ' and the second is the DevExpress default, so they are compared literally.
-            If IdProjectLookUpEdit.Text.ToString() = "[Vacío]" OrElse IdProjectLookUpEdit.Text.ToString() = "[EditValue is null]" Then
+            If IdProjectLookUpEdit.Text = "[Vacío]" OrElse IdProjectLookUpEdit.Text = "[EditValue is null]" Then
                 Me.Cursor = Cursors.Default
                 SetProgramMessage("")
                 Exit Sub
             End If
-            Dim id As Integer = Convert.ToInt32(IdProjectLookUpEdit.Text.ToString())
+            Dim id As Integer = Convert.ToInt32(IdProjectLookUpEdit.Text)
 
             ' The local project list is tried first. The license service is asked only when it has
             ' no match.
@@ -287,7 +287,7 @@ Public Class xANU110010
                 'verificar que el proyecto seleccionado pertenece a Auditanet
                 Dim vProjectValid As Boolean = myBook.ChkifBookExists("SATBrowserConfig")
                 If Not vProjectValid Then
-                    DevExpress.XtraEditors.XtraMessageBox.Show(($"El proyecto {oProject.ConfigurationName} no pertenece a Auditanet"))
+                    DevExpress.XtraEditors.XtraMessageBox.Show($"El proyecto {oProject.ConfigurationName} no pertenece a Auditanet")
                     Me.Cursor = Cursors.Default
                     SetProgramMessage("")
                     Exit Sub
@@ -296,12 +296,12 @@ Public Class xANU110010
                 ' Errors are sorted by the SQL client message text. Any other exception goes on to
                 ' the handler below.
                 If ex.Message.Contains("Error relacionado con la red") Then
-                    DevExpress.XtraEditors.XtraMessageBox.Show(($"No se logró conectar con el proyecto [{oProject.ConfigurationName}]"))
+                    DevExpress.XtraEditors.XtraMessageBox.Show($"No se logró conectar con el proyecto [{oProject.ConfigurationName}]")
                     Me.Cursor = Cursors.Default
                     SetProgramMessage("")
                     Exit Sub
                 ElseIf ex.Message.Contains("Cannot open database") Then
-                    DevExpress.XtraEditors.XtraMessageBox.Show(($"No se logró acceder a la base de datos [{oProject.EbookDatabase}]"))
+                    DevExpress.XtraEditors.XtraMessageBox.Show($"No se logró acceder a la base de datos [{oProject.EbookDatabase}]")
                     Me.Cursor = Cursors.Default
                     SetProgramMessage("")
                     Exit Sub
@@ -328,7 +328,7 @@ Public Class xANU110010
             Application.DoEvents()
             ' Rethrown from an event handler, so it reaches the application's unhandled-exception
             ' handling.
-            Throw New Exception(String.Format("IdProjectLookUpEdit_EditValueChanged:" & ex.Message))
+            Throw New Exception("IdProjectLookUpEdit_EditValueChanged:" & ex.Message)
         End Try
     End Sub
 
@@ -352,10 +352,9 @@ Public Class xANU110010
                     Dim XMLCSVConfig As String = My.Computer.FileSystem.ReadAllText($"{Application.StartupPath}\Config\{FileName}")
 
                     Dim bitacoraBAL As New CLS_BitacoraRenviNorBAL
-                    Dim bitacoraInfo As New CLS_BitacoraRenviNorInfo
                     ' Log record 1 is reused. When it exists only Mensaje changes. Otherwise the
                     ' event key, description and type are filled in before saving.
-                    bitacoraInfo = bitacoraBAL.GetEntityObject(1)
+                    Dim bitacoraInfo As CLS_BitacoraRenviNorInfo = bitacoraBAL.GetEntityObject(1)
                     If bitacoraInfo IsNot Nothing AndAlso bitacoraInfo.Id > 0 Then
                         bitacoraInfo.Mensaje = XMLCSVConfig
 
@@ -449,7 +448,7 @@ Public Class xANU110010
                 Me.Cursor = Cursors.Default
                 Application.DoEvents()
             Else
-                XtraMessageBox.Show(($"No se encontró el nombre del proyecto seleccionado [{IdProjectLookUpEdit.EditValue}]"), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                XtraMessageBox.Show($"No se encontró el nombre del proyecto seleccionado [{IdProjectLookUpEdit.EditValue}]", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 IdProjectLookUpEdit.EditValue = Nothing
                 Me.Cursor = Cursors.Default
                 Application.DoEvents()
@@ -462,9 +461,9 @@ Public Class xANU110010
 
     Private Sub DirSalidaButtonEdit_ButtonPressed(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles DirSalidaButtonEdit.ButtonPressed
         Try
-            Using foldbrowsdial As Windows.Forms.FolderBrowserDialog = New Windows.Forms.FolderBrowserDialog
-                If foldbrowsdial.ShowDialog() = DialogResult.OK Then
-                    DirSalidaButtonEdit.EditValue = foldbrowsdial.SelectedPath
+            Using folderDialog As Windows.Forms.FolderBrowserDialog = New Windows.Forms.FolderBrowserDialog
+                If folderDialog.ShowDialog() = DialogResult.OK Then
+                    DirSalidaButtonEdit.EditValue = folderDialog.SelectedPath
                 End If
             End Using
         Catch
@@ -480,7 +479,7 @@ Public Class xANU110010
                 Dim rowhandle As Integer = ProyectosGridView.FocusedRowHandle
                 If rowhandle >= 0 Then
                     Dim rfc As String = ProyectosGridView.GetFocusedRowCellValue("RFCEmpresa")
-                    Dim dialog As DialogResult = XtraMessageBox.Show(($"¿Desea eliminar el registro con RFC [{rfc}]?"), "Remover Registros", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                    Dim dialog As DialogResult = XtraMessageBox.Show($"¿Desea eliminar el registro con RFC [{rfc}]?", "Remover Registros", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                     If dialog = DialogResult.Yes Then
                         ' The grid is bound to dt, so this removes the row from dt too, and it
                         ' will not be saved.
