@@ -167,7 +167,7 @@ Namespace BusinessLayer
         Public Function GetTemplateFieldCollection() As CLS_Template_Field_Collection
             Dim objFieldCollection As New CLS_Template_Field_Collection
             ' Fields stack in section "E" 21 units apart, from Coord_Y 5 to 278.
-            Dim objField As New CLS_Template_Fields
+            Dim objField As CLS_Template_Fields
             'Field ENCABEZADO BASIC
             objField = New CLS_Template_Fields
             With objField

@@ -66,7 +66,7 @@ Namespace BusinessLayer
                 ' with a newline. For example: "CLS_VisoresSATBAL.Save: Sin datos en la entidad".
                 ' Only the message text is carried over. If the data layer prefixes its own
                 ' messages too, the prefixes stack one per line.
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
@@ -81,7 +81,7 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.GetEntityObjects()
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
@@ -97,13 +97,13 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.FindBy(ObjInfo)
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
 #End Region
 
-#Region " Save [OK]"
+#Region " Save"
 
         ''' <summary>
         ''' This returns the Id of the saved record: the new one after an insert, or the existing
@@ -126,13 +126,13 @@ Namespace BusinessLayer
                 End If
                 Return inttmp
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
 #End Region
 
-#Region " Delete [OK]"
+#Region " Delete"
 
         ''' <summary>
         ''' Eliminar un elemento del almacen
@@ -142,13 +142,13 @@ Namespace BusinessLayer
                 ' The count returned by the data layer is passed back unchanged.
                 Return VisoresSATDAL.Delete(Id)
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
 #End Region
 
-#Region " DeleteByYear [OK]"
+#Region " DeleteByYear"
 
         ''' <summary>
         ''' Eliminar elementos de un ejercicio.
@@ -159,13 +159,13 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.DeleteByYear(Year)
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
 #End Region
 
-#Region " DeleteAll [OK]"
+#Region " DeleteAll"
 
         ''' <summary>
         ''' Eliminar todos los elementos del almacen.
@@ -174,13 +174,13 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.DeleteAll()
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
 #End Region
 
-#Region " Destroy [OK]"
+#Region " Destroy"
 
         ''' <summary>
         ''' Cambia el estatus del objeto a Eliminado (Por Subir)
@@ -191,13 +191,13 @@ Namespace BusinessLayer
                 ' passed back unchanged.
                 Return VisoresSATDAL.Destroy(Id)
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
 #End Region
 
-#Region " DestroyByYear [OK]"
+#Region " DestroyByYear"
 
         ''' <summary>
         ''' Cambia el estatus de los objetos del ejercicio a eliminar.
@@ -207,13 +207,13 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.DestroyByYear(Year)
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
 #End Region
 
-#Region " DestroyAll [OK]"
+#Region " DestroyAll"
 
         ''' <summary>
         ''' Cambia el estatus de todos los objetos a eliminar.        
@@ -222,7 +222,7 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.DestroyAll()
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
@@ -239,7 +239,7 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.GetSimpleDatatableVersusVisoresSAT(ejercicioInicial, ejercicioFinal, origenSAT, tipoCFDISAT)
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 #End Region
@@ -251,7 +251,7 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.GetEntityObjectsVersusVisoresSAT(ejercicioInicial, ejercicioFinal, origenSAT, tipoCFDISAT)
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
@@ -266,7 +266,7 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.GetSimpleDatatableMonitorOfVisoresSAT(ejercicioInicial, ejercicioFinal)
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 #End Region
@@ -278,7 +278,7 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.GetEjercicios(MinEjercicio, MaxEjercicio)
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
@@ -290,7 +290,7 @@ Namespace BusinessLayer
                 ' the same error wrapping as the rest of the class.
                 Return VisoresSATDAL.CreateVarEnvLastUpdate()
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
@@ -300,7 +300,7 @@ Namespace BusinessLayer
                 ' caller.
                 Return VisoresSATDAL.GetVarEnvLastUpdate()
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 
@@ -308,7 +308,7 @@ Namespace BusinessLayer
             Try
                 Return VisoresSATDAL.SetVarEnvLastUpdate(LastUpdate)
             Catch ex As Exception
-                Throw New Exception(String.Format("{0}.{1}: {2}{3}", CStr(Me.GetType.Name), CStr(System.Reflection.MethodBase.GetCurrentMethod().Name), ex.Message, Environment.NewLine))
+                Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
         End Function
 

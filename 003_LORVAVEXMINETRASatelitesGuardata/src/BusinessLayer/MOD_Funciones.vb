@@ -43,7 +43,6 @@ Public Module MOD_Funciones
                 ' Only active books (estatus 'A') are matched. Single quotes in the name are
                 ' doubled, and the first row wins if several match.
                 sqlScript = String.Format("select tab_enc from dbMAESTRA m inner join dbCONF_BLOQ b on m.CVE_BLOQ=b.CVE_BLOQ where (b.estatus='A')and(b.des_bloq='{0}')", Replace(BookName, "'", "''"))
-                Dim bo As New CLS_BaseDataObject
                 dt = Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(sqlScript, conString)
                 If (dt IsNot Nothing) AndAlso (dt.Rows.Count > 0) Then
                     Return dt.Rows(0)("tab_enc").ToString.Trim

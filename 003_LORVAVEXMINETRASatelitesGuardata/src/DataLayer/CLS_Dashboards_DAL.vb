@@ -109,8 +109,8 @@ Namespace DataLayer
                 Dim folderPath = IO.Path.Combine(Environment.CurrentDirectory, "G_Icons")
                 If Not IO.Directory.Exists(folderPath) Then IO.Directory.CreateDirectory(folderPath)
                 ' Two calls for the same name within the same second produce the same file name.
-                Dim pdfName = $"{btnName}_{Date.Now:yyyyMMddHHmmss}.png"
-                Dim completePath = IO.Path.Combine(folderPath, pdfName)
+                Dim iconFileName = $"{btnName}_{Date.Now:yyyyMMddHHmmss}.png"
+                Dim completePath = IO.Path.Combine(folderPath, iconFileName)
 
                 ' For any other name no file is written, but the path is still returned.
                 Select Case btnName
@@ -128,7 +128,7 @@ Namespace DataLayer
                         My.Resources.internet.Save(completePath)
                 End Select
 
-                Return $"G_Icons{IO.Path.DirectorySeparatorChar}{pdfName}"
+                Return $"G_Icons{IO.Path.DirectorySeparatorChar}{iconFileName}"
             Catch ex As Exception
                 Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType().Name, System.Reflection.MethodInfo.GetCurrentMethod.Name, ex.Message, Environment.NewLine))
             End Try
