@@ -251,7 +251,7 @@ namespace AuditaNET.Forms
             this.FormNameBarStaticItem.Caption = "xANC110212";
             this.Name = "xANC110212";
             this.Text = "Comprobantes fiscales";
-            this.Activated += new System.EventHandler(this.xANC110010_Activated);
+            this.Activated += new System.EventHandler(this.xANC110212_Activated);
             this.Load += new System.EventHandler(this.xANC110212_Load);
             this.ResumeLayout(false);
         }

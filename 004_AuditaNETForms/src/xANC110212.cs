@@ -48,7 +48,7 @@ namespace AuditaNET.Forms
         /// <summary>
         /// Defaults to customers; verifyGridLayout changes it when a known source is chosen.
         /// </summary>
-        public string OrigenSeleccionado = "Clientes".Trim();
+        public string OrigenSeleccionado = "Clientes";
         /// <summary>
         /// Currency codes treated as pesos. A record's Moneda is trimmed and upper-cased before it
         /// is compared with these.
@@ -199,7 +199,7 @@ namespace AuditaNET.Forms
         }
 
         /// <summary>
-        /// Sets up the ribbon, settings and business objects for the current product. Enigma uses
+        /// Sets up the ribbon, settings and business objects for the current product. Guardata uses
         /// the GUARDATA settings and book 98. AuditaNET uses the SAT variants and book 99. Any
         /// other satellite value leaves CurrentSettings, BookId and the buttons as they were.
         /// </summary>
@@ -348,24 +348,24 @@ namespace AuditaNET.Forms
             try
             {
                 var GridLayout = new CLS_xtraGridControl();
-                if (origen == "Recibos de Nómina".Trim())
+                if (origen == "Recibos de Nómina")
                 {
-                    OrigenSeleccionado = "Recibos de Nómina".Trim();
+                    OrigenSeleccionado = "Recibos de Nómina";
                     GridLayout.RestoreDevexpressLayout(GetNameLayout("Recibos de Nómina"), ImportGrid1View);
                 }
-                else if (origen == "Clientes".Trim())
+                else if (origen == "Clientes")
                 {
 
-                    OrigenSeleccionado = "Clientes".Trim();
+                    OrigenSeleccionado = "Clientes";
                     GridLayout.RestoreDevexpressLayout(GetNameLayout("Clientes"), ImportGrid1View);
                     RFCEmisorGridColumn.Visible = false;
                     RazonSocialEmisorGridColumn.Visible = false;
                     RFCReceptorGridColumn.Visible = true;
                     RazonSocialReceptorGridColumn.Visible = true;
                 }
-                else if (origen == "Proveedores".Trim())
+                else if (origen == "Proveedores")
                 {
-                    OrigenSeleccionado = "Proveedores".Trim();
+                    OrigenSeleccionado = "Proveedores";
                     GridLayout.RestoreDevexpressLayout(GetNameLayout("Proveedores"), ImportGrid1View);
                     RFCEmisorGridColumn.Visible = true;
                     RazonSocialEmisorGridColumn.Visible = true;
@@ -380,7 +380,7 @@ namespace AuditaNET.Forms
         /// <summary>
         /// Appends the sources the user may see to OrigenlabelControl.Text as a quoted,
         /// comma-separated list. The permission indexes differ by product: AuditaNET uses 0 to 2
-        /// for the three sources. Enigma uses 0 for cancel, 1 for validate against the SAT, and 2
+        /// for the three sources. Guardata uses 0 for cancel, 1 for validate against the SAT, and 2
         /// to 4 for the sources. The text is appended to, so calling this twice repeats entries.
         /// When no permissions come back, the label and buttons keep their current state. Any error
         /// is shown in a message box, and sources added before the error stay in the label.
@@ -527,11 +527,11 @@ namespace AuditaNET.Forms
             // Customer income and supplier expense ("egreso") stay positive. For example, 100 at a
             // rate of 20.5 gives 2050. These two comparisons are case-sensitive, unlike the
             // payroll check below.
-            if ((_gInfo.Origen.Trim() == "Clientes".Trim() && _gInfo.TipoComprobante == "ingreso") || (_gInfo.Origen.Trim() == "Proveedores".Trim() && _gInfo.TipoComprobante == "egreso"))
+            if ((_gInfo.Origen.Trim() == "Clientes" && _gInfo.TipoComprobante == "ingreso") || (_gInfo.Origen.Trim() == "Proveedores" && _gInfo.TipoComprobante == "egreso"))
             {
                 _value = _value * _gInfo.TipoDeCambio;
             }
-            else if (string.Compare(_gInfo.Origen.Trim(), "Recibos de Nómina".Trim(), true) == 0 && string.Compare(_gInfo.TipoComprobante, "egreso", true) == 0)
+            else if (string.Compare(_gInfo.Origen.Trim(), "Recibos de Nómina", true) == 0 && string.Compare(_gInfo.TipoComprobante, "egreso", true) == 0)
             {
                 // A payroll receipt of type "egreso" is always negated. For example, 300 at rate 1
                 // gives -300. Here both the origin and the type are compared ignoring case.
@@ -551,7 +551,7 @@ namespace AuditaNET.Forms
         /// Only the first activation with bStart set does anything; bStart is cleared so later
         /// activations skip. bEnableEvents is left true only when it was true on entry.
         /// </summary>
-        private void xANC110010_Activated(object sender, EventArgs e)
+        private void xANC110212_Activated(object sender, EventArgs e)
         {
             if (bStart == true)
             {

@@ -88,7 +88,7 @@ namespace DevExpress.XtraGrid.Views.Base
 
 namespace DevExpress.XtraGrid.Views.Layout
 {
-    /// <summary>Used by no file: it holds the namespace that xANC110212.2.cs imports (line 11), without which 004 does not build.</summary>
+    /// <summary>Used by no file: it holds the namespace that xANC110212.Handlers.cs imports (line 11), without which 004 does not build.</summary>
     public class LayoutView : BaseView { }
 }
 

@@ -67,8 +67,7 @@ namespace AuditaNET.Forms
           }
           if (doc.IdPDF > 0)
           {
-            CLS_FileAttachInfo fileinfo = new CLS_FileAttachInfo();
-            fileinfo = new CLS_FileAttach().GetFileAttach(doc.IdPDF, true);
+            CLS_FileAttachInfo fileinfo = new CLS_FileAttach().GetFileAttach(doc.IdPDF, true);
             if (fileinfo == null)
             {
               throw new Exception("No se puede obtener el archivo adjunto");
@@ -276,8 +275,7 @@ namespace AuditaNET.Forms
                   string filename = string.Format("{0}.PDF", CurrentSettings.m_gMaestraBAL.GetMaestraOutputFileName(row, CurrentSettings.OutputNameFormat));
                   string destinoAttach = Path.Combine(destino, filename);
                   CLS_QRCodeBAL codigo = new CLS_QRCodeBAL();
-                  var XmlDet = new CLS_gComprobanteInfo();
-                  XmlDet = CurrentSettings.ComprobanteBAL.GetEntityObject(row.ID);
+                  var XmlDet = CurrentSettings.ComprobanteBAL.GetEntityObject(row.ID);
                   if ((XmlDet != null))
                   {
                     // The QR code is stored for this row before the PDF is produced and removed
@@ -289,8 +287,7 @@ namespace AuditaNET.Forms
                   // is rendered.
                   if (row.IdPDF > 0) //Si tiene archivo adjunto, Crystal se pierde
                   {
-                    CLS_FileAttachInfo FileInfo = new CLS_FileAttachInfo();
-                    FileInfo = new CLS_FileAttach().GetFileAttach(row.IdPDF, true);
+                    CLS_FileAttachInfo FileInfo = new CLS_FileAttach().GetFileAttach(row.IdPDF, true);
                     if (FileInfo != null && FileInfo.Id > 0)
                     {
                       CLS_FileAccess.WriteFile(destinoAttach, FileInfo.FileData);
@@ -301,7 +298,7 @@ namespace AuditaNET.Forms
                   {
                     CrystalDecisions.CrystalReports.Engine.ReportDocument classicRpt = null;
                     //Recibos de Nómina
-                    if (string.Equals(row.Origen.Trim(), "Recibos de Nómina".Trim()))
+                    if (string.Equals(row.Origen.Trim(), "Recibos de Nómina"))
                     {
                       classicRpt = classicRptRecibos;
                     }
@@ -392,9 +389,9 @@ namespace AuditaNET.Forms
                         Acuse = Regex.Replace(Acuse, ">\\s+<", "><", RegexOptions.None);
                         // The receipt is saved under the same output name format used for the
                         // invoice XML, so choosing the same folder overwrites that invoice file.
-                        var dir = new StreamWriter(Path.Combine(destino, string.Format("{0}.xml", CurrentSettings.m_gMaestraBAL.GetMaestraOutputFileName(row, CurrentSettings.OutputNameFormat))));
-                        dir.Write(Acuse);
-                        dir.Close();
+                        var writer = new StreamWriter(Path.Combine(destino, string.Format("{0}.xml", CurrentSettings.m_gMaestraBAL.GetMaestraOutputFileName(row, CurrentSettings.OutputNameFormat))));
+                        writer.Write(Acuse);
+                        writer.Close();
                         CLS_Bitacora_BAL.pushBitacoraSAT("Descargas de XML", string.Format("{0}-{1}.xml", row.Serie, row.Folio), "", 0, "Descarga OK", row.Origen, "");
                       }
                       else
@@ -644,13 +641,13 @@ namespace AuditaNET.Forms
     }
     private bool VerificaConexionEspirit(string StringConexionEspirit)
     {
-      CLS_ExportarEspirit_BAL gMaestraDal = new CLS_ExportarEspirit_BAL();
-      return gMaestraDal.VerificaConexionEspirit(StringConexionEspirit);
+      CLS_ExportarEspirit_BAL espiritBAL = new CLS_ExportarEspirit_BAL();
+      return espiritBAL.VerificaConexionEspirit(StringConexionEspirit);
     }
     private bool CompruebaBaseVaciaEspirit(string StringConexionEspirit)
     {
-      CLS_ExportarEspirit_BAL gMaestraDal = new CLS_ExportarEspirit_BAL();
-      return gMaestraDal.CompruebaBaseVaciaEspirit(StringConexionEspirit);
+      CLS_ExportarEspirit_BAL espiritBAL = new CLS_ExportarEspirit_BAL();
+      return espiritBAL.CompruebaBaseVaciaEspirit(StringConexionEspirit);
     }
 
     private void TrabajadoresEspiritbarButtonItem_ItemClick(object sender, ItemClickEventArgs e)
@@ -741,7 +738,7 @@ namespace AuditaNET.Forms
                 // index when lastBatch is computed inside the task.
                 await Task.Factory.StartNew(() =>
                 {
-                  bool lastBatch = i == (TempGridCheckMarkSelection.SelectedCount - 1) ? true : false;
+                  bool lastBatch = i == (TempGridCheckMarkSelection.SelectedCount - 1);
                   UpdateTaxs(TempGridCheckMarkSelection.SelectedCount, lastBatch);
                 });
                 // Reset only after UpdateTaxs has used the list, so each batch starts from an
