@@ -171,35 +171,31 @@ namespace AlraDex.BusinessLayer
         {
             try
             {
-                var _menuinfo = new CLS_MenuInfo();
-                _menuinfo.ParentId = 0; //should be 0.
-                _menuinfo.ProgramCode = m_AssemblyName;
+                var _menu = new CLS_MENU();
 
-                var _mENU = new CLS_MENU();
-
-                var _parid = _mENU.CreateMenuItem(0, "Desarrollos Especiales", "Desarrollos Especiales de Bradevik", m_AssemblyName);
-                var _cfgid = _mENU.CreateMenuItem(_parid, "Configuración", "", m_AssemblyName);
-                var _oprid = _mENU.CreateMenuItem(_parid, "Operación", "", m_AssemblyName);
-                var _reprt = _mENU.CreateMenuItem(_parid, "Reportes", "", m_AssemblyName);
-                var _procs = _mENU.CreateMenuItem(_parid, "Procesos", "", m_AssemblyName);
-                var _analyz = _mENU.CreateMenuItem(_reprt, "AUDITANET", "", m_AssemblyName);
-                var _guardt = _mENU.CreateMenuItem(_reprt, "GUARDATA", "", m_AssemblyName);
-                _mENU.CreateMenuItem(_cfgid, "Inicializa Sistema", "", m_AssemblyName);
-                _mENU.CreateMenuItem(_cfgid, "Configuración Básica", "", m_AssemblyName);
-                _mENU.CreateMenuItem(_oprid, "Diaria", "", m_AssemblyName);
+                var _parid = _menu.CreateMenuItem(0, "Desarrollos Especiales", "Desarrollos Especiales de Bradevik", m_AssemblyName);
+                var _cfgid = _menu.CreateMenuItem(_parid, "Configuración", "", m_AssemblyName);
+                var _oprid = _menu.CreateMenuItem(_parid, "Operación", "", m_AssemblyName);
+                var _reprt = _menu.CreateMenuItem(_parid, "Reportes", "", m_AssemblyName);
+                var _procs = _menu.CreateMenuItem(_parid, "Procesos", "", m_AssemblyName);
+                var _auditanet = _menu.CreateMenuItem(_reprt, "AUDITANET", "", m_AssemblyName);
+                var _guardata = _menu.CreateMenuItem(_reprt, "GUARDATA", "", m_AssemblyName);
+                _menu.CreateMenuItem(_cfgid, "Inicializa Sistema", "", m_AssemblyName);
+                _menu.CreateMenuItem(_cfgid, "Configuración Básica", "", m_AssemblyName);
+                _menu.CreateMenuItem(_oprid, "Diaria", "", m_AssemblyName);
 
                 // Each option runs the same executable; the last token of the arguments picks the
                 // report (ANAB1 summary, ANABD detail, CHK table check), and &USR and &PASS are
                 // placeholders passed to the suite.
-                _mENU.CreateMenuOption(_analyz, "Comprobantes Importados SAT TOP1", "", "EXE", m_DefaultBradevikExe, @"&USR &PASS ANAB1", null, "", m_AssemblyName, "");
-                _mENU.CreateMenuOption(_analyz, "Comprobantes Importados SAT DETALLE", "", "EXE", m_DefaultBradevikExe, @"&USR &PASS ANABD", null, "", m_AssemblyName, "");
+                _menu.CreateMenuOption(_auditanet, "Comprobantes Importados SAT TOP1", "", "EXE", m_DefaultBradevikExe, @"&USR &PASS ANAB1", null, "", m_AssemblyName, "");
+                _menu.CreateMenuOption(_auditanet, "Comprobantes Importados SAT DETALLE", "", "EXE", m_DefaultBradevikExe, @"&USR &PASS ANABD", null, "", m_AssemblyName, "");
 
                 // These options add a trailing "0" argument, which is the only difference from the
                 // AUDITANET options for the same reports.
-                _mENU.CreateMenuOption(_guardt, "Comprobantes Importados TOP1", "", "EXE", m_DefaultBradevikExe, @"&USR &PASS ANAB1 0", null, "", m_AssemblyName, "");
-                _mENU.CreateMenuOption(_guardt, "Comprobantes Importados DETALLE", "", "EXE", m_DefaultBradevikExe, @"&USR &PASS ANABD 0", null, "", m_AssemblyName, "");
+                _menu.CreateMenuOption(_guardata, "Comprobantes Importados TOP1", "", "EXE", m_DefaultBradevikExe, @"&USR &PASS ANAB1 0", null, "", m_AssemblyName, "");
+                _menu.CreateMenuOption(_guardata, "Comprobantes Importados DETALLE", "", "EXE", m_DefaultBradevikExe, @"&USR &PASS ANABD 0", null, "", m_AssemblyName, "");
 
-                _mENU.CreateMenuOption(_procs, "Verificación de tablas", "", "EXE", m_DefaultBradevikExe, "&USR &PASS CHK", null, "", m_AssemblyName, "");
+                _menu.CreateMenuOption(_procs, "Verificación de tablas", "", "EXE", m_DefaultBradevikExe, "&USR &PASS CHK", null, "", m_AssemblyName, "");
             }
             catch (Exception ex)
             {

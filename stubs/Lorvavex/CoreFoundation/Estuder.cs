@@ -4,15 +4,6 @@ using System.Data;
 using System.Linq;
 using LORVAVEX.PROCNASA.DataAccess;
 
-namespace LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects
-{
-    public class CLS_MenuInfo
-    {
-        public int ParentId { get; set; }
-        public string ProgramCode { get; set; }
-    }
-}
-
 namespace LORVAVEX.MINETRA.CoreFoundation.Estuder.BusinessLayer
 {
     /// <summary>The suite's menu tree (table dbMENU): items that group, and options that start a program.</summary>
