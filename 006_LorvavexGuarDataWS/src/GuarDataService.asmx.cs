@@ -103,7 +103,7 @@ namespace Lorvavex.GuarDataWS
                 {
                     // The DataSet is used only to read the UUID and the two RFCs before anything is
                     // written. Any parse failure is reported as an encoding error.
-                    dataSet.ReadXml((Stream)xmlBase64);
+                    dataSet.ReadXml(xmlBase64);
                 }
                 catch (Exception)
                 {
@@ -129,7 +129,7 @@ namespace Lorvavex.GuarDataWS
                 // The company may be either the issuer or the receiver. The invoice is rejected only
                 // when neither RFC matches, and the comparison is done after both sides are
                 // upper-cased.
-                if (!rfcEmisor.Equals(rfcEmpresa.ToUpper()) && !rfcReceptor.Equals(rfcEmpresa))
+                if (!rfcEmisor.Equals(rfcEmpresa) && !rfcReceptor.Equals(rfcEmpresa))
                 {
                     return SendError(string.Format("un XML correspondiente a la empresa: {0}", rfcEmpresa));
                 }
@@ -362,7 +362,7 @@ namespace Lorvavex.GuarDataWS
         /// <param name="rfcReceptor"></param>
         /// <param name="row"></param>
         /// <param name="bitacoraInfo"></param>
-        /// <param name="objComplementoExterior"></param>
+        /// <param name="complementoExterior"></param>
         private void ConfigureConnectionString(string connectionString, string rfcEmisor,
             string rfcReceptor,
             IList<CLS_ComercioExteriorInfo> complementoExterior, DataRow row,
@@ -412,7 +412,7 @@ namespace Lorvavex.GuarDataWS
         /// por el connectionString
         /// </summary>
         /// <param name="connectionString"></param>
-        /// <param name="objComplementoExterior"></param>
+        /// <param name="complementoExterior"></param>
         /// <param name="row"></param>
         /// <param name="bitacoraInfo"></param>
         private void ImportXMLDataToDataBase(string connectionString, IList<CLS_ComercioExteriorInfo> complementoExterior,
@@ -555,14 +555,13 @@ namespace Lorvavex.GuarDataWS
                         {
                             DataSet dataSet = new DataSet();
 
-                            dataSet.ReadXml((Stream)ReadDataStringXml(gMaestraObject.XML));
+                            dataSet.ReadXml(ReadDataStringXml(gMaestraObject.XML));
 
                             if (dataSet != null && dataSet.Tables.Contains("Nomina") && dataSet.Tables["Nomina"].Rows.Count > 0
                                 && dataSet.Tables["Nomina"].Columns.Contains("Version")
                                 && dataSet.Tables["Nomina"].Rows[0]["Version"].ToString().Equals("1.1"))
                             {
-                                IList<NominaEntity> nominaList = new List<NominaEntity>();
-                                nominaList = balRecibo.CreateNominaObject_List("",comprobante3_2);
+                                IList<NominaEntity> nominaList = balRecibo.CreateNominaObject_List("",comprobante3_2);
 
                                 if (nominaList != null && nominaList.Count > 0)
                                 {
@@ -853,7 +852,7 @@ namespace Lorvavex.GuarDataWS
             // The same two ü and Ü repairs from ReadDataBase64XML are applied to the file text.
             // The addenda and complement nodes are then removed so the DataSet below sees only
             // core tables plus Nomina.
-            comprobanteInfo.CFDXML = IO.ReadTextFile(GetRowValue(Row, "FullFileName").ToString().Trim()).Replace("Ã¼", "ü").Replace("Ãœ", "Ü");
+            comprobanteInfo.CFDXML = IO.ReadTextFile(GetRowValue(Row, "FullFileName").Trim()).Replace("Ã¼", "ü").Replace("Ãœ", "Ü");
             IO.RemoveAddendaNode(comprobanteInfo);
             IO.RemoveComplementosNode(ref comprobanteInfo);
 
@@ -926,7 +925,7 @@ namespace Lorvavex.GuarDataWS
                     BalRecibo.FillgMaestraObjectWithRecibo12_3_3_List(ref GMaestraObject, nominaEntity);
 
                     // This indexes clvNominaList by position, which assumes Save3_3_List added one
-                    // key per entry in the same order. ClaveNomina values appended on line 799
+                    // key per entry in the same order. ClaveNomina values appended above
                     // shift those positions, so later iterations can read a key meant for another
                     // entry or run out of range.
                     GMaestraObject.ClaveNomina = clvNominaList[count];
@@ -1024,7 +1023,7 @@ namespace Lorvavex.GuarDataWS
 
                         if (numClv > 0)
                         {
-                            GMaestraObject.uuid = string.Format("{0}-{1}", uuidAux2, numClv.ToString());
+                            GMaestraObject.uuid = string.Format("{0}-{1}", uuidAux2, numClv);
                         }
 
                         // A non-positive lastID or a missing comprobante stops the import before
@@ -1040,7 +1039,7 @@ namespace Lorvavex.GuarDataWS
 
                         if (numClv > 0)
                         {
-                            GComprobanteObject.UUID = string.Format("{0}-{1}", uuidAux2, numClv.ToString());
+                            GComprobanteObject.UUID = string.Format("{0}-{1}", uuidAux2, numClv);
                         }
 
                         BalgComprobante.Save(GComprobanteObject);
@@ -1060,17 +1059,17 @@ namespace Lorvavex.GuarDataWS
                         foreach (CLS_Impuestos impuestos in objPago33.Impuestos)
                         {
                             impuestos.OperacionId = lastIDPago;
-                            int lastIdInpuestos = balPagos.Insert4(impuestos, BalgMaestra.ConnectionString);
+                            int lastIdImpuestos = balPagos.Insert4(impuestos, BalgMaestra.ConnectionString);
 
                             foreach (LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_Retencion retencion in impuestos.Retenciones)
                             {
-                                retencion.OperacionId = lastIdInpuestos;
+                                retencion.OperacionId = lastIdImpuestos;
                                 balPagos.Insert5(retencion, BalgMaestra.ConnectionString);
                             }
 
                             foreach (LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_Traslado traslado in impuestos.Traslados)
                             {
-                                traslado.OperacionId = lastIdInpuestos;
+                                traslado.OperacionId = lastIdImpuestos;
                                 balPagos.Insert6(traslado, BalgMaestra.ConnectionString);
                             }
                         }
@@ -1209,11 +1208,11 @@ namespace Lorvavex.GuarDataWS
             return Monto;
         }
 
-        private string GetRowValue(DataRow row, string value)
+        private string GetRowValue(DataRow row, string column)
         {
             // DataRow returns DBNull, not null, for an empty cell, and DBNull.ToString() is "", so
             // a missing value becomes "" either way. An unknown column name throws.
-            object element = row[value];
+            object element = row[column];
 
             if (element == null)
             {
