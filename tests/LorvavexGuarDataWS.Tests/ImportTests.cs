@@ -19,7 +19,7 @@ using static LORVAVEX.PROCNASA.GLOBAL;
 namespace LorvavexGuarDataWS.Tests
 {
     /// <summary>
-    /// SetCFDI's import, started where the licence check would hand over: the project's configuration set as line 94
+    /// SetCFDI's import, started where the licence check would hand over: the project's configuration set as SetCFDI
     /// sets it (here a project in a fresh folder), the user LORVAVEX signed in, the uploaded file read into its row,
     /// then the service's own ConfigureConnectionString and what follows.
     /// </summary>
