@@ -110,7 +110,7 @@ Namespace BusinessLayer
         ''' one after an update.
         ''' </summary>
         Public Function Save(ByVal ObjInfo As CLS_VisoresSATInfo) As Integer
-            Dim inttmp As Integer
+            Dim result As Integer
             Try
                 ' This check sits inside the Try, so a missing entity also reaches the caller
                 ' through the wrapped message format.
@@ -119,12 +119,12 @@ Namespace BusinessLayer
                 ' layer is handed back. Any other Id, including a negative one, goes to Update,
                 ' and the caller gets back the same Id it passed in.
                 If ObjInfo.Id = 0 Then
-                    inttmp = VisoresSATDAL.Insert(ObjInfo)
+                    result = VisoresSATDAL.Insert(ObjInfo)
                 Else
                     VisoresSATDAL.Update(ObjInfo)
-                    inttmp = ObjInfo.Id
+                    result = ObjInfo.Id
                 End If
-                Return inttmp
+                Return result
             Catch ex As Exception
                 Throw New Exception(String.Format("{0}.{1}: {2}{3}", Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, Environment.NewLine))
             End Try
