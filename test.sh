@@ -4,6 +4,8 @@
 set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+# Mono's save dialog opens in the home's Desktop and, where there is none, waits behind a box that no test answers.
+mkdir -p "$HOME/Desktop"
 dotnet build GuardataSuite.slnx -nologo -v:q || { echo "0 passed, 1 failed"; exit 1; }
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 passed=0 failed=0
